@@ -1,0 +1,47 @@
+Imports Microsoft.Office.Interop.Excel
+Imports System.Reflection
+Imports log4net
+Public Class Q5_16
+    Inherits Q5Base
+    Dim logger As ILog = LogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
+    Protected Overrides Function Mark() As Boolean
+        Dim result As New clsResult
+        logger.Info("QE01")
+        Try
+            Dim ws As Integer = findSheetNumber("納品検査")
+            If ws > 0 Then
+                Dim sheet As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(ws)
+                Dim matchRow As Integer = 0
+                Dim valueA As String = sheet("B4").NumberFormat
+                ' B4 may carry either spelling: the whole prefix as one quoted literal, or each
+                ' character quoted separately. Both show コンテナ before the text.
+                If valueA.Equals("""コンテナ""@") Then
+                    matchRow = 1
+                ElseIf valueA.Equals("""コ""""ン""""テ""""ナ""@") Then
+                    matchRow = 2
+                End If
+                If matchRow <> 0 Then
+                    ' Rows 4 to 93, B4 included, must repeat B4's format exactly, giving one
+                    ' result per row.
+                    For row As Integer = 4 To 93
+                        Dim valueB As String = sheet("B" & row).NumberFormat
+                        result.AddResult(valueA.Equals(valueB))
+                    Next
+                Else
+                    result.AddResult(False)
+                End If
+                ' The neighbouring cells must stay General, so the format covers only B4:B93.
+                result.AddResult(sheet("A4").NumberFormat = "General")
+                result.AddResult(sheet("C4").NumberFormat = "General")
+                result.AddResult(sheet("B94").NumberFormat = "General")
+            Else
+                result.AddResult(False)
+            End If
+        Catch ex As Exception
+            logger.Warn("QE03")
+            result.AddResult(False)
+        End Try
+        logger.Info("QE02")
+        Return result.IsRight
+    End Function
+End Class
