@@ -57,8 +57,8 @@ Public Class Q1_02
                 result.AddResult(IsDBNull(formatCondition.Font.Color) OrElse CInt(formatCondition.Font.Color) = 0)
                 result.AddResult(IsDBNull(formatCondition.Font.Italic) OrElse Not CBool(formatCondition.Font.Italic))
                 result.AddResult(IsDBNull(formatCondition.Font.Bold) OrElse Not CBool(formatCondition.Font.Bold))
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rm)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(formatCondition)
+                If System.Runtime.InteropServices.Marshal.IsComObject(rm) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rm)
+                If System.Runtime.InteropServices.Marshal.IsComObject(formatCondition) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(formatCondition)
 
             Else
                 result.AddResult(False)
@@ -89,7 +89,7 @@ Public Class Q1_02
                     ' AndAlso keeps xNode from being read when no conditionalFormatting element
                     ' exists.
                     result.AddResult(xmlDoc_sheet.DocumentElement.GetElementsByTagName("conditionalFormatting").Count = 1 _
-                                         AndAlso xNode.Attributes.Item("sqref").Value = "B4:L139")
+                                         AndAlso xNode.Attributes("sqref").Value = "B4:L139")
                 Else
 
                     result.AddResult(False)

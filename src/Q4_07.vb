@@ -79,8 +79,8 @@ Public Class Q4_07
                         ' missing element or attribute throws into the Catch. Grouping by days
                         ' with an interval of 20 is what gives the 20-day column labels checked
                         ' above.
-                        result.AddResult(xmlDocument.DocumentElement.GetElementsByTagName("rangePr").Item(0).Attributes.Item("groupBy").Value = "days")
-                        result.AddResult(xmlDocument.DocumentElement.GetElementsByTagName("rangePr").Item(0).Attributes.Item("groupInterval").Value = "20")
+                        result.AddResult(xmlDocument.DocumentElement.GetElementsByTagName("rangePr").Item(0).Attributes("groupBy").Value = "days")
+                        result.AddResult(xmlDocument.DocumentElement.GetElementsByTagName("rangePr").Item(0).Attributes("groupInterval").Value = "20")
                     Else
                         result.AddResult(False)
                     End If

@@ -51,7 +51,7 @@ Public Class Q4_09
                         ' hashValue and saltValue are written only when the protection has a
                         ' password. Their presence is what separates a password-protected sheet
                         ' from one protected without a password.
-                        If (Not IsNothing(sheetProtection.Item(0).Attributes.Item("hashValue")) AndAlso Not IsNothing(sheetProtection.Item(0).Attributes.Item("saltValue"))) Then
+                        If (Not IsNothing(sheetProtection.Item(0).Attributes("hashValue")) AndAlso Not IsNothing(sheetProtection.Item(0).Attributes("saltValue"))) Then
                             result.AddResult(True)
                         Else
                             result.AddResult(False)

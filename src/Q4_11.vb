@@ -55,7 +55,7 @@ Public Class Q4_11
                                 ' The n-th chart found is paired with pivotTablen.xml, so this
                                 ' relies on chart order matching the pivot table file numbering.
                                 xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(folder, "xl\pivotTables\pivotTable" & chartCount & ".xml")))
-                                Dim fieldCount As Integer = CInt(xmlDocument.DocumentElement.GetElementsByTagName("pivotFields").Item(0).Attributes.Item("count").Value)
+                                Dim fieldCount As Integer = CInt(xmlDocument.DocumentElement.GetElementsByTagName("pivotFields").Item(0).Attributes("count").Value)
                                 ' Any field count other than 9 skips the last four points, so the
                                 ' task cannot reach 5.
                                 If fieldCount = 9 Then

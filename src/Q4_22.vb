@@ -76,10 +76,10 @@ Public Class Q4_22
                 result.AddResult(IsDBNull(_fc3.Font.Bold) OrElse CBool(_fc3.Font.Bold) = False)
 
                 'Foreign Objectを抹消する
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(_fc3)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(_fc2)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(_fc1)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(_fcs)
+                If System.Runtime.InteropServices.Marshal.IsComObject(_fc3) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_fc3)
+                If System.Runtime.InteropServices.Marshal.IsComObject(_fc2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_fc2)
+                If System.Runtime.InteropServices.Marshal.IsComObject(_fc1) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_fc1)
+                If System.Runtime.InteropServices.Marshal.IsComObject(_fcs) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_fcs)
 
                 Dim _xml As New Xml.XmlDocument()
                 Dim nt As Xml.XmlNameTable = _xml.NameTable

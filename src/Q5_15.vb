@@ -186,11 +186,11 @@ Public Class Q5_15
                                 Dim gsfNumDimtrDimValue As String = gsfNumDimtrDimList.Item(0).ChildNodes(0).InnerText
 
                                 For i As Integer = 0 To definedNameElem.Item(0).ChildNodes.Count - 1
-                                    If definedNameElem.Item(0).ChildNodes(i).Attributes.Item("name").Value.Contains(gsfNumDimValue) _
+                                    If definedNameElem.Item(0).ChildNodes(i).Attributes("name").Value.Contains(gsfNumDimValue) _
                                         AndAlso definedNameElem.Item(0).ChildNodes(i).InnerText = "納品検査!$D$4:$D$93" _
                                         Then
                                         LinkMatch += 1
-                                    ElseIf definedNameElem.Item(0).ChildNodes(i).Attributes.Item("name").Value.Contains(gsfNumDimtrDimValue) _
+                                    ElseIf definedNameElem.Item(0).ChildNodes(i).Attributes("name").Value.Contains(gsfNumDimtrDimValue) _
                                         AndAlso definedNameElem.Item(0).ChildNodes(i).InnerText = "納品検査!$C$4:$C$93" Then
                                         LinkMatch += 1
                                     End If

@@ -174,7 +174,7 @@ Public Class clsBackup
             'ルートノードの取得
             Dim rootNode As XmlNode = clsXml.GetRootNode(xmlDoc)
             '問題情報の取得
-            reviewMode = CType(CInt(rootNode.Item("questContainer").Attributes.Item("reviewMode").Value), velrovikExam.ReviewModes)
+            reviewMode = CType(CInt(rootNode.Item("questContainer").Attributes("reviewMode").Value), velrovikExam.ReviewModes)
 
         Catch ex As XmlException
             'ログ出力
@@ -203,7 +203,7 @@ Public Class clsBackup
             'ルートノードの取得
             Dim rootNode As XmlNode = clsXml.GetRootNode(xmlDoc)
             '問題情報の取得
-            isRandomMode = CBool(rootNode.Item("questContainer").Attributes.Item("randomMode").Value)
+            isRandomMode = CBool(rootNode.Item("questContainer").Attributes("randomMode").Value)
 
         Catch ex As XmlException
             'ログ出力
@@ -231,7 +231,7 @@ Public Class clsBackup
             'ルートノードの取得
             Dim rootNode As XmlNode = clsXml.GetRootNode(xmlDoc)
             '問題情報の取得
-            questContainerIndex = CInt(rootNode.Item("questContainer").Attributes.Item("questContainerIndex").Value)
+            questContainerIndex = CInt(rootNode.Item("questContainer").Attributes("questContainerIndex").Value)
 
         Catch ex As XmlException
             'ログ出力

@@ -691,7 +691,7 @@ Public MustInherit Class clsExcelQuest
 
             ' Entry names are decoded as Shift_JIS, and existing files from an earlier extraction
             ' are overwritten.
-            Using zip1 As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(workfilePath, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using zip1 As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(workfilePath, New Ionic.Zip.ReadOptions With {.Encoding = System.Text.Encoding.GetEncoding("shift_jis")})
                 zip1.ExtractExistingFile = Ionic.Zip.ExtractExistingFileAction.OverwriteSilently
                 zip1.ExtractAll(presentationFolder)
             End Using

@@ -267,4 +267,46 @@ Public Class velrovikPrintResult
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' 結果ページ(pnlPrint)を印刷する(印刷プレビューを表示する)。フォームを表示して(Load 後に)呼ぶ
+    ''' </summary>
+    Public Sub PrintResult()
+        Using bmp As New Bitmap(pnlPrint.Width, pnlPrint.Height),
+              g As Graphics = Graphics.FromImage(bmp),
+              doc As New PrintDocument,
+              dlg As New PrintPreviewDialog
+            ' Without a printer the preview cannot be made (Mono throws InvalidPrinterException).
+            If Not doc.PrinterSettings.IsValid Then
+                MessageBox.Show(Me, "プリンターがインストールされていないため、印刷できません。", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Return
+            End If
+            ' Mono's DrawToBitmap skips child controls, so each control is painted here,
+            ' back to front, at its place in pnlPrint.
+            Dim drawControl As Action(Of Control) = Nothing
+            drawControl = Sub(ctl As Control)
+                              Dim state = g.Save()
+                              g.TranslateTransform(ctl.Left, ctl.Top)
+                              g.IntersectClip(New Rectangle(0, 0, ctl.Width, ctl.Height))
+                              Dim pea As New PaintEventArgs(g, ctl.ClientRectangle)
+                              InvokePaintBackground(ctl, pea)
+                              InvokePaint(ctl, pea)
+                              For cnt As Integer = ctl.Controls.Count - 1 To 0 Step -1
+                                  If ctl.Controls(cnt).Visible Then drawControl(ctl.Controls(cnt))
+                              Next
+                              g.Restore(state)
+                          End Sub
+            g.TranslateTransform(-pnlPrint.Left, -pnlPrint.Top)
+            drawControl(pnlPrint)
+
+            '余白内に縦横比を保って収める
+            AddHandler doc.PrintPage,
+                Sub(sender As Object, e As PrintPageEventArgs)
+                    Dim scale As Single = Math.Min(e.MarginBounds.Width / bmp.Width, e.MarginBounds.Height / bmp.Height)
+                    e.Graphics.DrawImage(bmp, e.MarginBounds.Left, e.MarginBounds.Top, bmp.Width * scale, bmp.Height * scale)
+                End Sub
+            dlg.Document = doc
+            dlg.ShowDialog(Me)
+        End Using
+    End Sub
+
 End Class
