@@ -1,0 +1,107 @@
+Imports System.IO
+Imports Excel = Microsoft.Office.Interop.Excel
+
+Public Class GradingTests
+
+    ''' <summary>
+    ''' Grades one task the way the program does: its grader from the factory opens the study copy of its project's
+    ''' workbook in Excel, the user's work is done on Excel, then SetMark grades it and the project is closed.
+    ''' </summary>
+    Private Shared Function Grade(examNo As Short, questNo As Short, work As Action(Of Excel.Application), Optional sourcePath As String = Nothing) As Boolean
+        Dim categories As New clsExamQuestCategoryList
+        categories.SetCategoryList(examNo)
+        Dim fileName As String = categories.GetCategory(questNo).FileName
+        Dim studyFolder As New clsMosBase.clsStudyFolder
+        Assert.True(studyFolder.Open())
+        Try
+            Dim filePath As String = Path.Combine(studyFolder.Path, fileName)
+            File.Copy(If(sourcePath, clsMosBase.GetExamFilePath(examNo, fileName)), filePath, True)
+            Dim quest As clsOfficeQuest = clsOfficeQuest.CreateQuest(examNo, questNo)
+            Dim window As New clsExcelWindow
+            quest.Open(window, Nothing, filePath, True)
+            work(window.App)
+            quest.SetMark(False)
+            quest.Close(True)
+            Assert.Null(window.App)
+            Return quest.IsRight
+        Finally
+            studyFolder.Close()
+        End Try
+    End Function
+
+    Private Shared Function Sheet(app As Excel.Application, name As String) As Excel.Worksheet
+        Return app.ActiveWorkbook.Sheets(name)
+    End Function
+
+    <Fact>
+    Public Sub Exam1AutoRecoverTask()
+        Assert.True(Grade(1, 20, Sub(app) app.AutoRecover.Time = 15))
+        Assert.False(Grade(1, 20, Sub(app) app.AutoRecover.Time = 5))
+    End Sub
+
+    <Fact>
+    Public Sub Exam2SortByTask()
+        Assert.True(Grade(2, 4, Sub(app) Sheet(app, "販売品").Range("G4").Formula = "=SORTBY(B4:E16, E4:E16, 1, B4:B16, -1)"))
+        Assert.False(Grade(2, 4, Sub(app) Sheet(app, "販売品").Range("G4").Formula = "=SORT(B4:E16)"))
+    End Sub
+
+    <Fact>
+    Public Sub Exam3GoalSeekTask()
+        Assert.True(Grade(3, 19, Sub(app) Sheet(app, "試算表").Range("H5").Value = 923.0769))
+        Assert.False(Grade(3, 19, Sub(app) Sheet(app, "試算表").Range("H5").Value = 900))
+    End Sub
+
+    ''' <summary>
+    ''' Q4_21 reads the calculation mode from the workbook that SetMark unpacks.
+    ''' </summary>
+    <Fact>
+    Public Sub Exam4ManualCalculationTaskReadsTheUnpackedWorkbook()
+        Dim manualBook As String = Path.Combine(Path.GetTempPath(), "manual-calc.xlsx")
+        File.Copy(clsMosBase.GetExamFilePath(4, "mogi4-project5.xlsx"), manualBook, True)
+        Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(manualBook)
+            Dim xml As String = New StreamReader(zip("xl/workbook.xml").OpenReader()).ReadToEnd()
+            zip.UpdateEntry("xl/workbook.xml", xml.Replace("</sheets>", "</sheets><calcPr calcMode=""manual""/>"))
+            zip.Save()
+        End Using
+        Assert.True(Grade(4, 21, Sub(app) Return, manualBook))
+        Assert.False(Grade(4, 21, Sub(app) Return))
+    End Sub
+
+    <Fact>
+    Public Sub Exam5MinIfsTask()
+        Assert.True(Grade(5, 22, Sub(app) Sheet(app, "商品").Range("H4").Formula = "=MINIFS(E4:E15,D4:D15,H3)"))
+        Assert.False(Grade(5, 22, Sub(app)
+                                      Sheet(app, "商品").Range("H4").Formula = "=MINIFS(E4:E15,D4:D15,H3)"
+                                      Sheet(app, "商品").Range("I4").Value = 1
+                                  End Sub))
+    End Sub
+
+    <Fact>
+    Public Sub TaskWithoutGraderFallsBackToItsExamBaseAndGradesWrong()
+        Assert.IsType(Of Q3Base)(clsOfficeQuest.CreateQuest(3, 21))
+        Assert.False(Grade(3, 21, Sub(app) Return))
+    End Sub
+
+    Private Class MacroProbe
+        Inherits Q1Base
+        Public Function Lines(comps As Microsoft.Vbe.Interop.VBComponents) As List(Of String)
+            Return GetMacroCodeList(comps)
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub MacroCodeListDropsBlankLinesJoinsContinuationsAndKeepsIndentation()
+        Dim comps As New Microsoft.Vbe.Interop.VBComponents
+        comps.Add(1).CodeModule.AddFromString("Sub A()" & vbCrLf & "'" & vbCrLf & vbCrLf & "    .Add2 _" & vbCrLf & "        Key:=Range(""A1""), _" & vbCrLf & "        Order:=xlAscending" & vbCrLf & "End Sub")
+        comps.Add(1)
+        comps.Add(1).CodeModule.AddFromString("  " & vbCrLf & "Sub B()" & vbCrLf & "End Sub")
+        Assert.Equal({"Sub A()", "'", "    .Add2 Key:=Range(""A1""), Order:=xlAscending", "End Sub", "Sub B()", "End Sub"}, New MacroProbe().Lines(comps))
+    End Sub
+
+    <Fact>
+    Public Sub CompCodeIgnoresSpaces()
+        Assert.True(clsOfficeQuest.CompCode("    .Add2 Key:=Range(""A1""), Order:=xlAscending, DataOption:=xlSortNormal", ".Add2 Key :=Range(""A1""), Order:=xlAscending , DataOption:=xlSortNormal"))
+        Assert.False(clsOfficeQuest.CompCode(".Add2 Key:=Range(""A1"")", ".Add2 Key:=Range(""A2"")"))
+    End Sub
+
+End Class
