@@ -11,9 +11,9 @@ Public Class clsExamTimer
     Private _Watch As New Stopwatch
     Private _UseTime As Integer
 
-    ''' <param name="isResult">True: 結果表示用(計測しない), False: 計測を開始する</param>
-    Public Sub New(isResult As Boolean)
-        If Not isResult Then
+    ''' <param name="isStopped">True: 計測しない(結果表示用など), False: 計測を開始する</param>
+    Public Sub New(isStopped As Boolean)
+        If Not isStopped Then
             _Watch.Start()
         End If
     End Sub

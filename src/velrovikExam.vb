@@ -66,7 +66,8 @@ Public Class velrovikExam
             Return False
         End If
         If IsNothing(containerList) Then
-            ' 前の試験の設定ファイル(regiq)を残さない
+            ' 前の試験のファイルと設定ファイル(regiq)を残さない
+            _StudyFolder.Clear()
             If Directory.Exists(_BackupFolder) Then
                 clsMosBase.DeleteInnerFiles(_BackupFolder)
             End If

@@ -34,7 +34,9 @@ Public Class FormTests
 
     <Fact>
     Public Sub Exam2RunsToItsResult()
+        Menu.chkUseResult.Checked = True
         StartExam(1)
+        Menu.chkUseResult.Checked = False
         Assert.False(Menu.Visible)
         Assert.Equal("mogi2-project1.xlsx", ExamForm._Excel.App.ActiveWorkbook.Name)
         Assert.Contains(ExamForm._Exam.QuestList(0).Text, ExamForm.txtQuest.Text)
@@ -43,6 +45,9 @@ Public Class FormTests
         ExamForm.btnNextTask.PerformClick()
         Assert.Equal("タスク 4/6", ExamForm.lblTask.Text)
         ActiveSheet("販売品").Range("G4").Formula = "=SORTBY(B4:E16,E4:E16,1,B4:B16,-1)"
+        ExamForm.btnNextTask.PerformClick()
+        ExamForm.btnPrevTask.PerformClick()
+        Assert.Equal("○", ExamForm.lblMark.Text)
         ExamForm.btnEnd.PerformClick()
         Assert.True(ExamForm.ExamEnd)
         Assert.True(ExamForm.pnlReview.Visible)
