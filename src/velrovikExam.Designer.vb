@@ -105,6 +105,7 @@ Partial Class velrovikExam
         Me.txtQuest.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.txtQuest.Size = New System.Drawing.Size(868, 150)
         Me.txtQuest.TabIndex = 4
+        Me.txtQuest.TabStop = False
         '
         'btnPrevTask
         '

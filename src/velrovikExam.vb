@@ -82,6 +82,7 @@ Public Class velrovikExam
         Me.Text = clsMos.AppConstName
         Me.Location = New Point(0, Screen.PrimaryScreen.WorkingArea.Bottom - Height)
         lnkAnswer.Visible = exam.UseAnswer
+        setTextSize(_TextSize)
         _Timer = New clsExamTimer(exam.NoUseTimeCount)
         _Timer.UseTime = exam.ExamTime
         tmrExam.Start()
@@ -235,7 +236,6 @@ Public Class velrovikExam
         lblTask.Text = String.Format("タスク {0}/{1}", _Container.QuestIndex + 1, _Container.QuestList.Count)
         lblMark.Text = If(quest.IsMarked AndAlso (_Exam.UseResult OrElse Not isExam), If(quest.IsRight, "○", "×"), "")
         txtQuest.Text = quest.Text
-        txtQuest.Font = New Font(txtQuest.Font.FontFamily, _FontSizes(_TextSize - 1))
         btnPrevTask.Enabled = _Container.QuestIndex > 0
         btnNextTask.Enabled = _Container.QuestIndex < _Container.QuestList.Count - 1
         btnPrevProject.Visible = isExam
