@@ -23,9 +23,13 @@ Namespace Microsoft.Vbe.Interop
             If TypeOf Index Is String Then Return List.First(Function(c) c.Name = CStr(Index))
             Return List(CInt(Index) - 1)
         End Function
-        ' A new standard module named Module1, Module2…
+        ' A new standard module named by the first free Module1, Module2…
         Public Function Add(ComponentType As Integer) As VBComponent
-            Dim c As New VBComponent With {.Name = "Module" & (List.Count + 1)}
+            Dim n = 1
+            Do While List.Any(Function(x) x.Name = "Module" & n)
+                n += 1
+            Loop
+            Dim c As New VBComponent With {.Name = "Module" & n, .Kind = ComponentType}
             List.Add(c)
             Return c
         End Function
@@ -36,6 +40,7 @@ Namespace Microsoft.Vbe.Interop
     End Class
 
     Public Class VBComponent
+        Friend Kind As Integer ' 1 standard, 2 class, 100 document module
         Public Property Name As String
         Public ReadOnly Property CodeModule As New CodeModule
     End Class

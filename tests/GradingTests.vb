@@ -7,7 +7,7 @@ Public Class GradingTests
     ''' Grades one task the way the program does: its grader from the factory opens the study copy of its project's
     ''' workbook in Excel, the user's work is done on Excel, then SetMark grades it and the project is closed.
     ''' </summary>
-    Private Shared Function Grade(examNo As Short, questNo As Short, work As Action(Of Excel.Application), Optional sourcePath As String = Nothing) As Boolean
+    Friend Shared Function Grade(examNo As Short, questNo As Short, work As Action(Of Excel.Application), Optional sourcePath As String = Nothing) As Boolean
         Dim categories As New clsExamQuestCategoryList
         categories.SetCategoryList(examNo)
         Dim fileName As String = categories.GetCategory(questNo).FileName
@@ -29,7 +29,7 @@ Public Class GradingTests
         End Try
     End Function
 
-    Private Shared Function Sheet(app As Excel.Application, name As String) As Excel.Worksheet
+    Friend Shared Function Sheet(app As Excel.Application, name As String) As Excel.Worksheet
         Return app.ActiveWorkbook.Sheets(name)
     End Function
 
