@@ -58,6 +58,9 @@ Namespace Microsoft.Vbe.Interop
                 Return String.Join(vbCrLf, Code.Skip(StartLine - 1).Take(Count))
             End Get
         End Property
+        Public Sub DeleteLines(StartLine As Integer, Optional Count As Integer = 1)
+            Code.RemoveRange(StartLine - 1, Count)
+        End Sub
         Public Sub AddFromString(Str As String)
             Code.AddRange(Str.Replace(vbCrLf, vbLf).TrimEnd(ChrW(10)).Split(ChrW(10)))
         End Sub

@@ -1,0 +1,73 @@
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports VBIDE = Microsoft.Vbe.Interop
+
+''' <summary>
+''' Each task starts from the state its grader expects: the exam workbooks hold it and Workbooks.Open loads it.
+''' </summary>
+Public Class StartingStateTests
+
+    <Fact>
+    Public Sub EveryTaskGradesWrongOnItsUntouchedWorkbook()
+        Dim right As New List(Of String)
+        For exam As Short = 1 To 5
+            For quest As Short = 1 To 25
+                If GradingTests.Grade(exam, quest, Sub(app) Return) Then right.Add("Q" & exam & "_" & quest.ToString("00"))
+            Next
+        Next
+        Assert.Empty(right)
+    End Sub
+
+    ''' <summary>
+    ''' Q1_07 puts a slicer on the pivot table that 前年度分析 starts with; Q1_12 adds a data field to the one on 7月集計.
+    ''' </summary>
+    <Fact>
+    Public Sub StartingPivotTablesTakeTheWork()
+        Assert.True(GradingTests.Grade(1, 7, Sub(app)
+                                                 Dim pt As Excel.PivotTable = GradingTests.Sheet(app, "前年度分析").PivotTables(1)
+                                                 Dim cache = app.ActiveWorkbook.SlicerCaches.Add2(pt, "会員区分")
+                                                 cache.Slicers.Add(GradingTests.Sheet(app, "前年度分析"), , "会員区分")
+                                                 cache.VisibleSlicerItemsList = {"ブロンズ"}
+                                             End Sub))
+        Dim addCount = Sub(app As Excel.Application, style As String)
+                           Dim pt As Excel.PivotTable = GradingTests.Sheet(app, "7月集計").PivotTables(1)
+                           pt.AddDataField(pt.PivotFields("受注番号"), "受注件数", Excel.XlConsolidationFunction.xlCount).Position = 1
+                           pt.PivotFields("合計 / 金額").Position = 2
+                           pt.TableStyle2 = style
+                           pt.DataBodyRange = GradingTests.Sheet(app, "7月集計").Range("B5:C17")
+                       End Sub
+        Assert.True(GradingTests.Grade(1, 12, Sub(app) addCount(app, "PivotStyleLight17")))
+        Assert.False(GradingTests.Grade(1, 12, Sub(app) addCount(app, "PivotStyleLight16")))
+    End Sub
+
+    <Fact>
+    Public Sub GroupedRowsAreUngrouped()
+        Assert.True(GradingTests.Grade(2, 19, Sub(app) GradingTests.Sheet(app, "就活塾").Range("A4:A48").Rows.OutlineLevel = 1))
+        Assert.False(GradingTests.Grade(2, 19, Sub(app) GradingTests.Sheet(app, "就活塾").Range("A4:A40").Rows.OutlineLevel = 1))
+    End Sub
+
+    ''' <summary>
+    ''' Q3_10 deletes the macro that mogi3-project3.xlsm holds; Q4_15 records one beside the document modules Excel lists.
+    ''' </summary>
+    <Fact>
+    Public Sub MacrosAndDocumentModules()
+        Assert.True(GradingTests.Grade(3, 10, Sub(app)
+                                                  With app.ActiveWorkbook.VBProject.VBComponents.Item("Module1").CodeModule
+                                                      .DeleteLines(1, .CountOfLines)
+                                                  End With
+                                              End Sub))
+        Dim record = Sub(app As Excel.Application)
+                         Dim module1 As VBIDE.VBComponent = app.ActiveWorkbook.VBProject.VBComponents.Add(1)
+                         Assert.Equal("Module1", module1.Name)
+                         module1.CodeModule.AddFromString(String.Join(vbCrLf, {"Sub テーブル書式()", "'", "' Macro1 Macro", "'", "'",
+                             "    Sheets(""売上明細"").Select", "    Range(""売上明細[[#Headers],[売上日]]"").Select",
+                             "    ActiveSheet.ListObjects(""売上明細"").TableStyle = ""TableStyleLight19""",
+                             "    ActiveSheet.ListObjects(""売上明細"").ShowAutoFilterDropDown = True", "    Range(""A1"").Select", "End Sub"}))
+                     End Sub
+        Assert.True(GradingTests.Grade(4, 15, record))
+        Assert.False(GradingTests.Grade(4, 15, Sub(app)
+                                                   record(app)
+                                                   app.CommandBars("Stop Recording").Visible = True
+                                               End Sub))
+    End Sub
+
+End Class
