@@ -29,7 +29,6 @@ Public Class BorderTests
                            Next
                        End Sub
             Assert.True(GradingTests.Grade(CShort(t(0)), CShort(t(1)), work), $"Q{t(0)}_{t(1)}")
-            Assert.False(GradingTests.Grade(CShort(t(0)), CShort(t(1)), Sub(app) Return), $"Q{t(0)}_{t(1)} untouched")
         Next
     End Sub
 

@@ -1,4 +1,3 @@
-Imports System.IO
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports MOS365.Tests.GradingTests
 
@@ -82,15 +81,9 @@ Public Class ExcelStateTests
     ''' </summary>
     <Fact>
     Public Sub Exam5ScenarioSummaryOnAnAddedSheetTask()
-        Dim saved As String = Path.Combine(Path.GetTempPath(), "scenarios.xlsx")
-        File.Copy(clsMosBase.GetExamFilePath(5, "mogi5-project4.xlsx"), saved, True)
-        Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(saved)
-            Dim xml As String = New StreamReader(zip("xl/worksheets/sheet4.xml").OpenReader()).ReadToEnd()
-            Dim cells = Function(a As Integer, b As Integer) String.Format("<inputCells r=""D4"" val=""{0}""/><inputCells r=""D5"" val=""{1}""/><inputCells r=""D6"" val=""200""/>", a, b)
-            zip.UpdateEntry("xl/worksheets/sheet4.xml", xml.Replace("</sheetData>", "</sheetData><scenarios current=""1"" show=""1"" sqref=""G8"">" &
-                "<scenario name=""シナリオA"" locked=""1"" count=""3"">" & cells(300, 0) & "</scenario><scenario name=""シナリオB"" locked=""1"" count=""3"">" & cells(0, 300) & "</scenario></scenarios>"), Text.Encoding.UTF8)
-            zip.Save()
-        End Using
+        Dim cells = Function(x As Integer, y As Integer) String.Format("<inputCells r=""D4"" val=""{0}""/><inputCells r=""D5"" val=""{1}""/><inputCells r=""D6"" val=""200""/>", x, y)
+        Dim saved As String = GradingTests.Saved(5, "mogi5-project4.xlsx", ("xl/worksheets/sheet4.xml", Function(xml) xml.Replace("</sheetData>", "</sheetData><scenarios current=""1"" show=""1"" sqref=""G8"">" &
+            "<scenario name=""シナリオA"" locked=""1"" count=""3"">" & cells(300, 0) & "</scenario><scenario name=""シナリオB"" locked=""1"" count=""3"">" & cells(0, 300) & "</scenario></scenarios>")))
         Dim summary = Sub(app As Excel.Application, f7 As Integer)
                           Dim ws As Excel.Worksheet = app.ActiveWorkbook.Worksheets.Add(After:=Sheet(app, "輸送コスト"))
                           ws.Name = "シナリオ情報"

@@ -8,29 +8,53 @@ Public Class GradingTests
     ''' workbook in Excel, the user's work is done on Excel, then SetMark grades it and the project is closed.
     ''' </summary>
     Friend Shared Function Grade(examNo As Short, questNo As Short, work As Action(Of Excel.Application), Optional sourcePath As String = Nothing) As Boolean
-        Dim categories As New clsExamQuestCategoryList
-        categories.SetCategoryList(examNo)
-        Dim fileName As String = categories.GetCategory(questNo).FileName
         Dim studyFolder As New clsMosBase.clsStudyFolder
         Assert.True(studyFolder.Open())
         Try
-            Dim filePath As String = Path.Combine(studyFolder.Path, fileName)
-            File.Copy(If(sourcePath, clsMosBase.GetExamFilePath(examNo, fileName)), filePath, True)
-            Dim quest As clsOfficeQuest = clsOfficeQuest.CreateQuest(examNo, questNo)
-            Dim window As New clsExcelWindow
-            quest.Open(window, Nothing, filePath, True)
-            work(window.App)
-            quest.SetMark(False)
-            quest.Close(True)
-            Assert.Null(window.App)
-            Return quest.IsRight
+            Return GradeIn(studyFolder, examNo, questNo, work, sourcePath)
         Finally
             studyFolder.Close()
         End Try
     End Function
 
+    ''' <summary>
+    ''' Grades one task in a study folder that stays open, as during an exam.
+    ''' </summary>
+    Friend Shared Function GradeIn(studyFolder As clsMosBase.clsStudyFolder, examNo As Short, questNo As Short, work As Action(Of Excel.Application), Optional sourcePath As String = Nothing) As Boolean
+        Dim categories As New clsExamQuestCategoryList
+        categories.SetCategoryList(examNo)
+        Dim fileName As String = categories.GetCategory(questNo).FileName
+        Dim filePath As String = Path.Combine(studyFolder.Path, fileName)
+        File.Copy(If(sourcePath, clsMosBase.GetExamFilePath(examNo, fileName)), filePath, True)
+        Dim quest As clsOfficeQuest = clsOfficeQuest.CreateQuest(examNo, questNo)
+        Dim window As New clsExcelWindow
+        quest.Open(window, Nothing, filePath, True)
+        work(window.App)
+        quest.SetMark(False)
+        quest.Close(True)
+        Assert.Null(window.App)
+        Return quest.IsRight
+    End Function
+
     Friend Shared Function Sheet(app As Excel.Application, name As String) As Excel.Worksheet
         Return app.ActiveWorkbook.Sheets(name)
+    End Function
+
+    ''' <summary>
+    ''' A copy of the exam workbook with parts as Excel's Save writes them; each part's
+    ''' new text is made from its old one ("" when missing).
+    ''' </summary>
+    Friend Shared Function Saved(examNo As Short, fileName As String, ParamArray parts() As (Name As String, Xml As Func(Of String, String))) As String
+        Dim savedBook As String = Path.Combine(Path.GetTempPath(), "saved-" & fileName)
+        File.Copy(clsMosBase.GetExamFilePath(examNo, fileName), savedBook, True)
+        Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(savedBook)
+            For Each p In parts
+                Dim old As String = If(zip.ContainsEntry(p.Name), New StreamReader(zip(p.Name).OpenReader()).ReadToEnd(), "")
+                zip.UpdateEntry(p.Name, Text.Encoding.UTF8.GetBytes(p.Xml(old)))
+            Next
+            zip.Save()
+        End Using
+        Return savedBook
     End Function
 
     <Fact>
@@ -56,13 +80,7 @@ Public Class GradingTests
     ''' </summary>
     <Fact>
     Public Sub Exam4ManualCalculationTaskReadsTheUnpackedWorkbook()
-        Dim manualBook As String = Path.Combine(Path.GetTempPath(), "manual-calc.xlsx")
-        File.Copy(clsMosBase.GetExamFilePath(4, "mogi4-project5.xlsx"), manualBook, True)
-        Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(manualBook)
-            Dim xml As String = New StreamReader(zip("xl/workbook.xml").OpenReader()).ReadToEnd()
-            zip.UpdateEntry("xl/workbook.xml", xml.Replace("</sheets>", "</sheets><calcPr calcMode=""manual""/>"))
-            zip.Save()
-        End Using
+        Dim manualBook As String = Saved(4, "mogi4-project5.xlsx", ("xl/workbook.xml", Function(x) x.Replace("</sheets>", "</sheets><calcPr calcMode=""manual""/>")))
         Assert.True(Grade(4, 21, Sub(app) Return, manualBook))
         Assert.False(Grade(4, 21, Sub(app) Return))
     End Sub

@@ -1,5 +1,3 @@
-Imports System.IO
-Imports System.Text
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports MOS365.Tests.GradingTests
 Imports Rec = System.Collections.Generic.Dictionary(Of String, Object)
@@ -57,23 +55,6 @@ Public Class PivotTests
         pt.RowRange = ws.Range(ws.Cells(r0, c0), ws.Cells(r, c0))
         pt.DataBodyRange = ws.Range(ws.Cells(r0 + 1, c0 + 1), ws.Cells(r, c0 + data.Length))
     End Sub
-
-    ''' <summary>
-    ''' A copy of the exam workbook with the parts Excel's Save writes for the pivot table or chart; each part's
-    ''' new text is made from its old one ("" when missing).
-    ''' </summary>
-    Private Shared Function Saved(examNo As Short, fileName As String, ParamArray parts() As (Name As String, Xml As Func(Of String, String))) As String
-        Dim savedBook As String = Path.Combine(Path.GetTempPath(), "saved-" & fileName)
-        File.Copy(clsMosBase.GetExamFilePath(examNo, fileName), savedBook, True)
-        Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(savedBook)
-            For Each p In parts
-                Dim old As String = If(zip.ContainsEntry(p.Name), New StreamReader(zip(p.Name).OpenReader()).ReadToEnd(), "")
-                zip.UpdateEntry(p.Name, Encoding.UTF8.GetBytes(p.Xml(old)))
-            Next
-            zip.Save()
-        End Using
-        Return savedBook
-    End Function
 
     ''' <summary>
     ''' Q2_25 and Q3_22: a calculated field added through CalculatedFields becomes a data field ("合計 / 次期目標",
@@ -180,7 +161,7 @@ Public Class PivotTests
     End Sub
 
     ''' <summary>
-    ''' The graders read the layout: TableRange1's cells (Q1_10, Q3_18, Q5_24), the row items as laid out (Q1_03,
+    ''' The graders read the layout: TableRange1's cells (Q1_10, Q3_18, Q5_24), the cells laid out (Q4_07), the row items as laid out (Q1_03,
     ''' Q2_12), DataBodyRange's size (Q1_12, Q3_11), RowRange and ColumnRange (Q5_13) and the row lines (Q4_25).
     ''' </summary>
     <Fact>
@@ -273,6 +254,19 @@ Public Class PivotTests
                       End Sub
         Assert.True(Grade(4, 25, Sub(app) members(app, "B3:F101")))
         Assert.False(Grade(4, 25, Sub(app) members(app, "B3:F60")))
+
+        ' 税込代金 by 利用区分 with 利用日 in groups of 20 days across; the grouping is in the saved pivot cache.
+        Dim days = Sub(app As Excel.Application, firstGroup As String)
+                       Dim ws = Sheet(app, "利用区分"), pt = NewPivot(ws, "利用履歴", "A3")
+                       pt.AddFields("利用区分")
+                       pt.AddDataField(pt.PivotFields("税込代金"))
+                       ws.Range("A3:F4").Value = New Object(,) {{"合計 / 税込代金", "列ラベル", "", "", "", ""},
+                           {"行ラベル", firstGroup, "2024/5/21 - 2024/6/9", "2024/6/10 - 2024/6/29", "2024/6/30 - 2024/7/1", "総計"}}
+                   End Sub
+        Dim byDays = Saved(4, "mogi4-project2.xlsx", ("xl/pivotCache/pivotCacheDefinition1.xml", Function(x) $"<pivotCacheDefinition xmlns=""{Main}""><cacheFields count=""1"">" &
+            "<cacheField name=""利用日""><fieldGroup base=""1""><rangePr groupBy=""days"" groupInterval=""20""/></fieldGroup></cacheField></cacheFields></pivotCacheDefinition>"))
+        Assert.True(Grade(4, 7, Sub(app) days(app, "2024/5/1 - 2024/5/20"), byDays))
+        Assert.False(Grade(4, 7, Sub(app) days(app, "2024/5/1 - 2024/5/10"), byDays))
 
         ' On a new sheet, 月日 grouped by month into the field 月 (月日).
         Dim months = Sub(app As Excel.Application, value As String)

@@ -9,34 +9,31 @@ Public Class StartingStateTests
     <Fact>
     Public Sub EveryTaskGradesWrongOnItsUntouchedWorkbook()
         Dim right As New List(Of String)
-        For exam As Short = 1 To 5
-            For quest As Short = 1 To 25
-                If GradingTests.Grade(exam, quest, Sub(app) Return) Then right.Add("Q" & exam & "_" & quest.ToString("00"))
+        Dim studyFolder As New clsMosBase.clsStudyFolder
+        Assert.True(studyFolder.Open())
+        Try
+            For exam As Short = 1 To 5
+                For quest As Short = 1 To 25
+                    If GradingTests.GradeIn(studyFolder, exam, quest, Sub(app) Return) Then right.Add("Q" & exam & "_" & quest.ToString("00"))
+                Next
             Next
-        Next
+        Finally
+            studyFolder.Close()
+        End Try
         Assert.Empty(right)
     End Sub
 
     ''' <summary>
-    ''' Q1_07 puts a slicer on the pivot table that 前年度分析 starts with; Q1_12 adds a data field to the one on 7月集計.
+    ''' Q1_07 puts a slicer on the pivot table that 前年度分析 starts with (Q1_12's start on 7月集計: PivotTests).
     ''' </summary>
     <Fact>
-    Public Sub StartingPivotTablesTakeTheWork()
+    Public Sub StartingPivotTableTakesTheSlicer()
         Assert.True(GradingTests.Grade(1, 7, Sub(app)
                                                  Dim pt As Excel.PivotTable = GradingTests.Sheet(app, "前年度分析").PivotTables(1)
                                                  Dim cache = app.ActiveWorkbook.SlicerCaches.Add2(pt, "会員区分")
                                                  cache.Slicers.Add(GradingTests.Sheet(app, "前年度分析"), , "会員区分")
                                                  cache.VisibleSlicerItemsList = {"ブロンズ"}
                                              End Sub))
-        Dim addCount = Sub(app As Excel.Application, style As String)
-                           Dim pt As Excel.PivotTable = GradingTests.Sheet(app, "7月集計").PivotTables(1)
-                           pt.AddDataField(pt.PivotFields("受注番号"), "受注件数", Excel.XlConsolidationFunction.xlCount).Position = 1
-                           pt.PivotFields("合計 / 金額").Position = 2
-                           pt.TableStyle2 = style
-                           pt.DataBodyRange = GradingTests.Sheet(app, "7月集計").Range("B5:C17")
-                       End Sub
-        Assert.True(GradingTests.Grade(1, 12, Sub(app) addCount(app, "PivotStyleLight17")))
-        Assert.False(GradingTests.Grade(1, 12, Sub(app) addCount(app, "PivotStyleLight16")))
     End Sub
 
     <Fact>
