@@ -29,7 +29,7 @@ Namespace Microsoft.Vbe.Interop
             Do While List.Any(Function(x) x.Name = "Module" & n)
                 n += 1
             Loop
-            Dim c As New VBComponent With {.Name = "Module" & n, .Kind = ComponentType}
+            Dim c As New VBComponent With {.Name = "Module" & n}
             List.Add(c)
             Return c
         End Function
@@ -40,7 +40,6 @@ Namespace Microsoft.Vbe.Interop
     End Class
 
     Public Class VBComponent
-        Friend Kind As Integer ' 1 standard, 2 class, 100 document module
         Public Property Name As String
         Public ReadOnly Property CodeModule As New CodeModule
     End Class
