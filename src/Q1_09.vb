@@ -42,7 +42,7 @@ Public Class Q1_09
                             End If
                             If (pvtData.SourceName = "利用時間") Then status += 1
                             If (pvtData.[Function] = Excel.XlConsolidationFunction.xlSum) Then status += 1
-                            If ((CType(pivot.PivotFields(), Excel.PivotFields).Count = 0) AndAlso
+                            If ((CType(pivot.ColumnFields(), Excel.PivotFields).Count = 0) AndAlso
                                 (CType(pivot.DataFields(), Excel.PivotFields).Count = 1) AndAlso
                                 (CType(pivot.RowFields(), Excel.PivotFields).Count = 1)) Then
                                 status += 1

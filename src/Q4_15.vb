@@ -24,7 +24,7 @@ Public Class Q4_15 : Inherits Q4Base
                 Dim tstr As String() = {
                     "Sub テーブル書式()",
                     "'",
-                    "' Macro1 Macro",
+                    "' テーブル書式 Macro",
                     "'",
                     "'",
                     "    Sheets(""売上明細"").Select",

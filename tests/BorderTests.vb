@@ -20,16 +20,29 @@ Public Class BorderTests
             New Object() {4S, 5S, "利用履歴", "N7:N10", "=AVERAGEIFS(利用履歴[利用代金],利用履歴[利用区分],M{r},利用履歴[会員種別],$M$6)"},
             New Object() {4S, 20S, "住宅ローン", "C8:F10", "=NPER($C$3/12,{c}$7,$B{r},0,$C$4)"}}
         For Each t In tasks
-            Dim work = Sub(app As Excel.Application)
-                           Dim area As Excel.Range = GradingTests.Sheet(app, CStr(t(2))).Range(t(3))
-                           For r = 1 To area.Rows.Count
-                               For c = 1 To area.Columns.Count
-                                   area(r, c).Formula = CStr(t(4)).Replace("{r}", CStr(area.Row + r - 1)).Replace("{c}", Chr(63 + area.Column + c))
-                               Next
-                           Next
-                       End Sub
-            Assert.True(GradingTests.Grade(CShort(t(0)), CShort(t(1)), work), $"Q{t(0)}_{t(1)}")
+            Assert.True(GradingTests.Grade(CShort(t(0)), CShort(t(1)), Sub(app) Fill(GradingTests.Sheet(app, CStr(t(2))).Range(t(3)), CStr(t(4)))), $"Q{t(0)}_{t(1)}")
         Next
+    End Sub
+
+    Private Shared Sub Fill(area As Excel.Range, formula As String)
+        For r = 1 To area.Rows.Count
+            For c = 1 To area.Columns.Count
+                area(r, c).Formula = formula.Replace("{r}", CStr(area.Row + r - 1)).Replace("{c}", Chr(63 + area.Column + c))
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' An edge is one line for the two cells beside it: F9:F12's right border is G9:G12's left one, so removing it
+    ''' from F9:F12 loses the border Q1_13 keeps.
+    ''' </summary>
+    <Fact>
+    Public Sub KeptBorderRemovedFromTheNeighbouringSideGradesWrong()
+        Assert.False(GradingTests.Grade(1, 13, Sub(app)
+                                                   Dim ws = GradingTests.Sheet(app, "ローンプラン")
+                                                   Fill(ws.Range("C9:F12"), "=PMT($C$3/12,$B{r},{c}$8)")
+                                                   ws.Range("F9:F12").Borders(Excel.XlBordersIndex.xlEdgeRight).LineStyle = Excel.XlLineStyle.xlLineStyleNone
+                                               End Sub))
     End Sub
 
 End Class

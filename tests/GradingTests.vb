@@ -69,9 +69,12 @@ Public Class GradingTests
         Assert.False(Grade(2, 4, Sub(app) Sheet(app, "販売品").Range("G4").Formula = "=SORT(B4:E16)"))
     End Sub
 
+    ''' <summary>
+    ''' Goal Seek makes H8 (= H5 × 975) reach 900,000 and leaves 923.076923… in H5.
+    ''' </summary>
     <Fact>
     Public Sub Exam3GoalSeekTask()
-        Assert.True(Grade(3, 19, Sub(app) Sheet(app, "試算表").Range("H5").Value = 923.0769))
+        Assert.True(Grade(3, 19, Sub(app) Sheet(app, "試算表").Range("H5").Value = 900000 / 975))
         Assert.False(Grade(3, 19, Sub(app) Sheet(app, "試算表").Range("H5").Value = 900))
     End Sub
 

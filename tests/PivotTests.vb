@@ -109,6 +109,24 @@ Public Class PivotTests
     End Sub
 
     ''' <summary>
+    ''' Q1_09: the sum of 利用時間 by 会員区分 (the source's fifth field) under a 3-D pie pivot chart, with no column field.
+    ''' </summary>
+    <Fact>
+    Public Sub PieChartPivotTask()
+        Dim usage = Sub(app As Excel.Application, columnField As Object)
+                        Dim ws = Sheet(app, "会員区分別集計"), pt = NewPivot(ws, Sheet(app, "2024年度利用状況").Range("B3:J207"), "A3")
+                        pt.AddFields("会員区分", columnField)
+                        pt.AddDataField(pt.PivotFields("利用時間"))
+                        Dim chart As Excel.Chart = DirectCast(ws.ChartObjects(), Excel.ChartObjects).Add().Chart
+                        chart.ChartType = Excel.XlChartType.xl3DPie
+                        DirectCast(chart.SeriesCollection(), Excel.SeriesCollection).NewSeries()
+                        chart.PivotLayout.PivotTable = pt
+                    End Sub
+        Assert.True(Grade(1, 9, Sub(app) usage(app, Nothing)))
+        Assert.False(Grade(1, 9, Sub(app) usage(app, "施設")))
+    End Sub
+
+    ''' <summary>
     ''' Q2_20, Q4_06, Q4_11: a field lists its source column's values as items in ascending order; hiding some
     ''' filters the pivot. The pivot chart's and pivot table's parts are as Excel's Save writes them.
     ''' </summary>

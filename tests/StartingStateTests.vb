@@ -55,7 +55,7 @@ Public Class StartingStateTests
         Dim record = Sub(app As Excel.Application)
                          Dim module1 As VBIDE.VBComponent = app.ActiveWorkbook.VBProject.VBComponents.Add(1)
                          Assert.Equal("Module1", module1.Name)
-                         module1.CodeModule.AddFromString(String.Join(vbCrLf, {"Sub テーブル書式()", "'", "' Macro1 Macro", "'", "'",
+                         module1.CodeModule.AddFromString(String.Join(vbCrLf, {"Sub テーブル書式()", "'", "' テーブル書式 Macro", "'", "'",
                              "    Sheets(""売上明細"").Select", "    Range(""売上明細[[#Headers],[売上日]]"").Select",
                              "    ActiveSheet.ListObjects(""売上明細"").TableStyle = ""TableStyleLight19""",
                              "    ActiveSheet.ListObjects(""売上明細"").ShowAutoFilterDropDown = True", "    Range(""A1"").Select", "End Sub"}))
