@@ -43,7 +43,7 @@ Public Class Q1_24
         'チャートは存在するか
         For Each chartPath In charts
           'ファイル名を抜く
-          Dim xmlPath As String = chartPath.Substring(chartPath.LastIndexOf("\") + 1, chartPath.Length - chartPath.LastIndexOf("\") - 1)
+          Dim xmlPath As String = IO.Path.GetFileName(chartPath)
           ' Funnel and other newer chart types are saved as chartEx parts, so only those are
           ' counted.
           If xmlPath.StartsWith("chartEx") Then

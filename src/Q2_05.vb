@@ -41,7 +41,7 @@ Public Class Q2_05
 				Dim files = Directory.GetFiles(System.IO.Path.Combine(msg, "xl\charts"), "*", SearchOption.TopDirectoryOnly)
 
 				For Each i In files
-					Dim FileName = i.Substring(i.LastIndexOf("\") + 1, i.Length - i.LastIndexOf("\") - 1)
+					Dim FileName = IO.Path.GetFileName(i)
 					' Pareto and other newer chart types are stored as chartEx parts, so only
 					' those files are counted.
 					If FileName.StartsWith("chartEx") Then

@@ -32,7 +32,7 @@ Public Class Q4_17 : Inherits Q4Base
                 _path = System.IO.Path.Combine(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName), "__" & _Book403.Name)
                 ' GetFiles throws when xl\charts is missing, which is caught as a failure.
                 For Each item As String In Directory.GetFiles(System.IO.Path.Combine(_path, "xl\charts"), "*", IO.SearchOption.TopDirectoryOnly)
-                    If item.Substring(item.LastIndexOf("\") + 1, item.Length - item.LastIndexOf("\") - 1).StartsWith("chartEx") Then
+                    If IO.Path.GetFileName(item).StartsWith("chartEx") Then
                         _chartnum += 1
                     End If
                 Next

@@ -149,7 +149,7 @@ Public Class Q5_15
                 For Each filepath As String In IO.Directory.GetFiles(IO.Path.Combine(strBookDir, "xl\charts"), "*", IO.SearchOption.TopDirectoryOnly)
                     ' This keeps only the file name; for example, ...\xl\charts\chartEx1.xml gives
                     ' chartEx1.xml.
-                    Dim chartname As String = filepath.Substring(filepath.LastIndexOf("\") + 1, filepath.Length - filepath.LastIndexOf("\") - 1)
+                    Dim chartname As String = IO.Path.GetFileName(filepath)
                     If chartname.StartsWith("chartEx") Then
                         chartExCount += 1
                     End If

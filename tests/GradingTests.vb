@@ -88,6 +88,19 @@ Public Class GradingTests
         Assert.False(Grade(4, 21, Sub(app) Return))
     End Sub
 
+    ''' <summary>
+    ''' Q2_05 finds the Pareto chart's chartEx part in the unpacked workbook by its file name and follows its
+    ''' category and value names to the cells they refer to.
+    ''' </summary>
+    <Fact>
+    Public Sub Exam2ParetoChartTaskReadsTheSavedChartExPart()
+        Dim chartBook As String = Saved(2, "mogi2-project1.xlsx",
+            ("xl/charts/chartEx1.xml", Function(x) "<cx:chartSpace xmlns:cx=""http://schemas.microsoft.com/office/drawing/2014/chartex""><cx:chartData><cx:data id=""0""><cx:strDim type=""cat""><cx:f>_xlchart.v1.0</cx:f></cx:strDim><cx:numDim type=""val""><cx:f>_xlchart.v1.2</cx:f></cx:numDim></cx:data></cx:chartData></cx:chartSpace>"),
+            ("xl/workbook.xml", Function(x) x.Replace("</sheets>", "</sheets><definedNames><definedName name=""_xlchart.v1.0"" hidden=""1"">返品件数!$B$4:$B$8</definedName><definedName name=""_xlchart.v1.1"" hidden=""1"">返品件数!$C$3</definedName><definedName name=""_xlchart.v1.2"" hidden=""1"">返品件数!$C$4:$C$8</definedName></definedNames>")))
+        Assert.True(Grade(2, 5, Sub(app) DirectCast(Sheet(app, "返品件数").ChartObjects(), Excel.ChartObjects).Add().Chart.ChartType = Excel.XlChartType.xlPareto, chartBook))
+        Assert.False(Grade(2, 5, Sub(app) Return))
+    End Sub
+
     <Fact>
     Public Sub Exam5MinIfsTask()
         Assert.True(Grade(5, 22, Sub(app) Sheet(app, "商品").Range("H4").Formula = "=MINIFS(E4:E15,D4:D15,H3)"))
