@@ -26,11 +26,10 @@ Public Class Q3_21
                 ' シートのインスタンスを取得
                 wSheet = _Excel.App.ActiveWorkbook.Sheets(wSheetNo)
 
-                Dim i As Integer
-                For i = 4 To 139
+                For i As Integer = 4 To 139
                     ' The format string must contain both "#,##0" and "@_", as in Q3_11.
-                    wRes.AddResult(CStr(wSheet.Range("L" & i).NumberFormat).IndexOf("#,##0") >= 0 AndAlso
-                                   CStr(wSheet.Range("L" & i).NumberFormat).IndexOf("@_") >= 0)
+                    Dim wFormat As String = CStr(wSheet.Range("L" & i).NumberFormat)
+                    wRes.AddResult(wFormat.IndexOf("#,##0") >= 0 AndAlso wFormat.IndexOf("@_") >= 0)
                 Next
 
                 ' The header and the cell below the column keep General.
