@@ -23,11 +23,11 @@ Public Class Q1_09
                 ' A sheet with no shapes adds no result.
                 If (wsTarget.Shapes.Count > 0) Then
                     For Each shape As Excel.Shape In wsTarget.Shapes
-                        Dim chart As Excel.Chart = CType(shape.OLEFormat.Object, Excel.ChartObject).Chart
                         ' The count restarts at zero for each shape. All five checks below must
                         ' pass for the same chart, and the first such chart ends the loop.
                         Dim status As Integer = 0
                         If (shape.Type = Office.MsoShapeType.msoChart) Then
+                            Dim chart As Excel.Chart = CType(shape.OLEFormat.Object, Excel.ChartObject).Chart
                             pivot = chart.PivotLayout.PivotTable
                             ' The row field is taken by position, the fifth field of the source.
                             pvtRow = CType(pivot.PivotFields(5), Excel.PivotField)

@@ -28,7 +28,7 @@ Public Class Q1_25
       ' Exactly one watch is allowed.
       result.AddResult(wkWatches.Count = 1)
       Dim actual = New String() {"$D$7"}
-      Dim wkRange As Microsoft.Office.Interop.Excel.Range = wkWatches(0).Source
+      Dim wkRange As Microsoft.Office.Interop.Excel.Range = wkWatches(1).Source
       ' The watched cell must lie in a workbook with one of these two names.
       result.AddResult(CType(wkRange.Worksheet.Parent, Microsoft.Office.Interop.Excel.Workbook).Name = "mogi1-project5.xlsm" OrElse CType(wkRange.Worksheet.Parent, Microsoft.Office.Interop.Excel.Workbook).Name = "mogi1-25.xlsm")
       For Count As Integer = 0 To actual.Length - 1

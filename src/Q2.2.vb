@@ -131,13 +131,13 @@ Public Class Q2_24
                     If .Shapes.Count > 0 Then
                         For i = 1 To .Shapes.Count
                             If .Shapes.Item(i).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
-                                chartObj = .ChartObjects(i)
+                                chartObj = .Shapes.Item(i).OLEFormat.Object
                                 chart = chartObj.Chart
                                 lstSeries = chart.SeriesCollection()
                                 result.AddResult(chart.HasTitle = False)
                                 result.AddResult(chart.HasLegend = True)
                                 result.AddResult(chart.ChartType = XlChartType.xl3DColumnStacked)
-                                result.AddResult(chart.Axes(XlAxisType.xlCategory, XlAxisGroup.xlPrimary) = True)
+                                result.AddResult(chart.HasAxis(XlAxisType.xlCategory, XlAxisGroup.xlPrimary) = True)
                                 shapeCntChart += 1
                             End If
                         Next i

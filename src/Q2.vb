@@ -22,38 +22,38 @@ Public Class Q2_10
                     ' Row 4, for example, accepts =WEEKDAY(B4,2), =WEEKDAY(B4,11) or the same two
                     ' with the structured reference; types 2 and 11 both number Monday as 1 and
                     ' Sunday as 7.
-                    res.AddResult(clsExcelQuest.CompFormula(work_sheet("C" & row).Formula, "=WEEKDAY(B" & row & ",2)") _
-                                  OrElse clsExcelQuest.CompFormula(work_sheet("C" & row).Formula, "=WEEKDAY(B" & row & ",11)") _
-                                  OrElse clsExcelQuest.CompFormula(work_sheet("C" & row).Formula, "=WEEKDAY([@開催日],2)") _
-                                  OrElse clsExcelQuest.CompFormula(work_sheet("C" & row).Formula, "=WEEKDAY([@開催日],11)"))
+                    res.AddResult(clsExcelQuest.CompFormula(work_sheet.Range("C" & row).Formula, "=WEEKDAY(B" & row & ",2)") _
+                                  OrElse clsExcelQuest.CompFormula(work_sheet.Range("C" & row).Formula, "=WEEKDAY(B" & row & ",11)") _
+                                  OrElse clsExcelQuest.CompFormula(work_sheet.Range("C" & row).Formula, "=WEEKDAY([@開催日],2)") _
+                                  OrElse clsExcelQuest.CompFormula(work_sheet.Range("C" & row).Formula, "=WEEKDAY([@開催日],11)"))
                     ' Each pass checks the formatting of the next row's C cell, so formatting is
                     ' checked for C5 to C35 but never for C4. At row 35 the cell below, C36, must
                     ' have no formula, so the column must not run past row 35.
                     If row <> 35 Then
                         '最終行ではない場合、次の行の書式を確認する
-                        res.AddResult(work_sheet("C" & row + 1).Font.Color = 0)
+                        res.AddResult(work_sheet.Range("C" & row + 1).Font.Color = 0)
                         ' All eight borders must have no line style, yet the top edge must still
                         ' report thin weight.
-                        res.AddResult(work_sheet("C" & row + 1).Borders(Excel.XlBordersIndex.xlDiagonalDown).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
-                             work_sheet("C" & row + 1).Borders(Excel.XlBordersIndex.xlDiagonalUp).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
-                             work_sheet("C" & row + 1).Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
-                             work_sheet("C" & row + 1).Borders(Excel.XlBordersIndex.xlEdgeLeft).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
-                             work_sheet("C" & row + 1).Borders(Excel.XlBordersIndex.xlEdgeRight).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
-                             work_sheet("C" & row + 1).Borders(Excel.XlBordersIndex.xlEdgeTop).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
-                             work_sheet("C" & row + 1).Borders(Excel.XlBordersIndex.xlInsideHorizontal).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
-                             work_sheet("C" & row + 1).Borders(Excel.XlBordersIndex.xlInsideVertical).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
-                             work_sheet("C" & row + 1).Borders(Excel.XlBordersIndex.xlEdgeTop).Weight = Excel.XlBorderWeight.xlThin)
-                        res.AddResult(work_sheet("C" & row + 1).HorizontalAlignment = Excel.XlHAlign.xlHAlignGeneral)
-                        res.AddResult(work_sheet("C" & row + 1).VerticalAlignment = Excel.XlVAlign.xlVAlignCenter)
+                        res.AddResult(work_sheet.Range("C" & row + 1).Borders(Excel.XlBordersIndex.xlDiagonalDown).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
+                             work_sheet.Range("C" & row + 1).Borders(Excel.XlBordersIndex.xlDiagonalUp).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
+                             work_sheet.Range("C" & row + 1).Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
+                             work_sheet.Range("C" & row + 1).Borders(Excel.XlBordersIndex.xlEdgeLeft).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
+                             work_sheet.Range("C" & row + 1).Borders(Excel.XlBordersIndex.xlEdgeRight).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
+                             work_sheet.Range("C" & row + 1).Borders(Excel.XlBordersIndex.xlEdgeTop).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
+                             work_sheet.Range("C" & row + 1).Borders(Excel.XlBordersIndex.xlInsideHorizontal).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
+                             work_sheet.Range("C" & row + 1).Borders(Excel.XlBordersIndex.xlInsideVertical).LineStyle = Excel.XlLineStyle.xlLineStyleNone AndAlso
+                             work_sheet.Range("C" & row + 1).Borders(Excel.XlBordersIndex.xlEdgeTop).Weight = Excel.XlBorderWeight.xlThin)
+                        res.AddResult(work_sheet.Range("C" & row + 1).HorizontalAlignment = Excel.XlHAlign.xlHAlignGeneral)
+                        res.AddResult(work_sheet.Range("C" & row + 1).VerticalAlignment = Excel.XlVAlign.xlVAlignCenter)
                         ' With that numbering 6 and 7 are Saturday and Sunday, so those become 休日,
                         ' and a blank weekday number gives a blank. This check runs only for rows
                         ' 4 to 34.
-                        res.AddResult(clsExcelQuest.CompFormula(work_sheet("D" & row).Formula, "=IF([@曜日番号]="""",""""," &
+                        res.AddResult(clsExcelQuest.CompFormula(work_sheet.Range("D" & row).Formula, "=IF([@曜日番号]="""",""""," &
                              "IF([@曜日番号]>=6,""休日"",""平日""))"))
 
                     Else
                         '最終行の場合は値の確認のみ
-                        res.AddResult(work_sheet("C" & row + 1).Formula = "")
+                        res.AddResult(work_sheet.Range("C" & row + 1).Formula = "")
                     End If
                 Next
 
@@ -104,7 +104,7 @@ Public Class Q2_11
                             ' The field checks read whichever pivot table is first on this sheet,
                             ' whatever chart is being looked at.
                             Dim pivotTable As Microsoft.Office.Interop.Excel.PivotTable = work_sheet.PivotTables(1)
-                            If CType(chart_obj.SeriesCollection(index), Microsoft.Office.Interop.Excel.Series).ChartType = Microsoft.Office.Interop.Excel.XlChartType.xlBarClustered Then
+                            If CType(chart_obj.SeriesCollection(1), Microsoft.Office.Interop.Excel.Series).ChartType = Microsoft.Office.Interop.Excel.XlChartType.xlBarClustered Then
                                 cnt = cnt + 1
                             End If
                             ' Exactly one row field, captioned 区分, is required.
@@ -112,8 +112,8 @@ Public Class Q2_11
                                 pivotTable.RowFields().count = 1 Then
                                 cnt = cnt + 1
                             End If
-                            If pivotTable().item(1).caption = "地区" AndAlso
-                                pivotTable().count = 1 Then
+                            If pivotTable.ColumnFields().item(1).caption = "地区" AndAlso
+                                pivotTable.ColumnFields().count = 1 Then
                                 cnt = cnt + 1
                             End If
                         End If
@@ -239,8 +239,8 @@ Public Class Q2_13
                 Dim work_sheet As Microsoft.Office.Interop.Excel._Worksheet
                 work_sheet = _Excel.App.ActiveWorkbook.Sheets(sheetNumber)
                 Dim intChangeFrom As Integer = 0
-                Dim destination As String = Replace(work_sheet("C4").Formula, " ", "")
-                Dim target As String = work_sheet("C4").NumberFormat
+                Dim destination As String = Replace(work_sheet.Range("C4").Formula, " ", "")
+                Dim target As String = work_sheet.Range("C4").NumberFormat
                 ' C4's format picks which of the four accepted formats every row must then share.
                 ' Any other format leaves intChangeFrom at 0, so only the displayed text is
                 ' compared.
@@ -260,18 +260,18 @@ Public Class Q2_13
                     '値の種類でNumberFormatの値が異なるので切り替える
                     Select Case intChangeFrom
                         Case 1
-                            res.AddResult(work_sheet("C" & row).NumberFormat = "mmm-yyyy")
+                            res.AddResult(work_sheet.Range("C" & row).NumberFormat = "mmm-yyyy")
                         Case 2
-                            res.AddResult(work_sheet("C" & row).NumberFormat = "[$-409]mmm-yyyy;@")
+                            res.AddResult(work_sheet.Range("C" & row).NumberFormat = "[$-409]mmm-yyyy;@")
                         Case 3
-                            res.AddResult(work_sheet("C" & row).NumberFormat = "[$-409]mmm-yyyy")
+                            res.AddResult(work_sheet.Range("C" & row).NumberFormat = "[$-409]mmm-yyyy")
                         Case 4
-                            res.AddResult(work_sheet("C" & row).NumberFormat = "mmm-yyyy;@")
+                            res.AddResult(work_sheet.Range("C" & row).NumberFormat = "mmm-yyyy;@")
                     End Select
 
                     ' Text is what Excel displays, so a different format or a column too narrow
                     ' changes it even when the stored date is right.
-                    res.AddResult(work_sheet("C" & row).Text.Equals(dateArrayList(row - 4)))
+                    res.AddResult(work_sheet.Range("C" & row).Text.Equals(dateArrayList(row - 4)))
                     'trueの間だけチェックする
                     If Not res.IsRight Then
                         Exit For
@@ -281,8 +281,8 @@ Public Class Q2_13
                 If res.IsRight Then
                     ' For a multi-cell range, NumberFormat reads General only when every cell in
                     ' it is General.
-                    res.AddResult(work_sheet("B4:B48").NumberFormat = "General")
-                    res.AddResult(work_sheet("D4:D48").NumberFormat = "General")
+                    res.AddResult(work_sheet.Range("B4:B48").NumberFormat = "General")
+                    res.AddResult(work_sheet.Range("D4:D48").NumberFormat = "General")
                 End If
             Else
                 res.AddResult(False)

@@ -61,7 +61,7 @@ Public Class Q2_01
 
 						For i As Integer = 0 To address.Length - 1
 
-							Dim _Range As Range = targetWorksheet(address(i))
+							Dim _Range As Range = targetWorksheet.Range(address(i))
 
 							'データの入力規則が１以上２０以下の整数である
 							ret.AddResult(_Range.Validation.Type = XlDVType.xlValidateWholeNumber)

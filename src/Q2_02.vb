@@ -25,22 +25,22 @@ Public Class Q2_02
 				Dim targetWorksheet As _Worksheet = targetWorkbook.Sheets(sheetNum)
 
 				'セルのロック
-				ret.AddResult(Not CBool(targetWorksheet("D9").Locked))						'[D9]セルがロックされていない
-				ret.AddResult(Not CBool(targetWorksheet("C14:C18").Locked))					'セル範囲(C14:C18)がロックされていない
-				ret.AddResult(Not CBool(targetWorksheet("G14:G18").Locked))					'[G14:G18]セル範囲がロックされていない
+				ret.AddResult(Not CBool(targetWorksheet.Range("D9").Locked))						'[D9]セルがロックされていない
+				ret.AddResult(Not CBool(targetWorksheet.Range("C14:C18").Locked))					'セル範囲(C14:C18)がロックされていない
+				ret.AddResult(Not CBool(targetWorksheet.Range("G14:G18").Locked))					'[G14:G18]セル範囲がロックされていない
 
-				ret.AddResult(targetWorksheet("A1:I8").Locked)								'セル範囲(A1:I8)にロックが設定されている
-				ret.AddResult(targetWorksheet("A9:C9").Locked)								'[A9:C9]セル範囲にロックが設定されている
-				ret.AddResult(targetWorksheet("A10:D12").Locked)							'セル範囲(A10:D12)にロックが設定されている
-				ret.AddResult(targetWorksheet("E9:I12").Locked)								'[E9:I12]セル範囲にロックが設定されている
-				ret.AddResult(targetWorksheet("A13:I13").Locked)							'[A13:I13]セル範囲にロックが設定されている
-				ret.AddResult(targetWorksheet("A14:B18").Locked)							'セル範囲(A14:B18)にロックが設定されている
-				ret.AddResult(targetWorksheet("D14:F18").Locked)							'セル範囲(D14:F18)にロックが設定されている
-				ret.AddResult(targetWorksheet("H14:I18").Locked)							'[H14:I18]セル範囲にロックが設定されている
-				ret.AddResult(targetWorksheet("A19:I22").Locked)							'[A19:I22]セル範囲にロックが設定されている
+				ret.AddResult(targetWorksheet.Range("A1:I8").Locked)								'セル範囲(A1:I8)にロックが設定されている
+				ret.AddResult(targetWorksheet.Range("A9:C9").Locked)								'[A9:C9]セル範囲にロックが設定されている
+				ret.AddResult(targetWorksheet.Range("A10:D12").Locked)							'セル範囲(A10:D12)にロックが設定されている
+				ret.AddResult(targetWorksheet.Range("E9:I12").Locked)								'[E9:I12]セル範囲にロックが設定されている
+				ret.AddResult(targetWorksheet.Range("A13:I13").Locked)							'[A13:I13]セル範囲にロックが設定されている
+				ret.AddResult(targetWorksheet.Range("A14:B18").Locked)							'セル範囲(A14:B18)にロックが設定されている
+				ret.AddResult(targetWorksheet.Range("D14:F18").Locked)							'セル範囲(D14:F18)にロックが設定されている
+				ret.AddResult(targetWorksheet.Range("H14:I18").Locked)							'[H14:I18]セル範囲にロックが設定されている
+				ret.AddResult(targetWorksheet.Range("A19:I22").Locked)							'[A19:I22]セル範囲にロックが設定されている
 
-				ret.AddResult(targetWorksheet(targetWorksheet.Cells(1, 9), targetWorksheet.Cells(targetWorksheet.Cells.Rows.CountLarge, targetWorksheet.Cells.Columns.CountLarge)).Locked)	'I列以降にロックが設定されている
-				ret.AddResult(targetWorksheet(targetWorksheet.Cells(20, 1), targetWorksheet.Cells(targetWorksheet.Cells.Rows.CountLarge, targetWorksheet.Cells.Columns.CountLarge)).Locked)	'２０行目以降にロックが設定されている
+				ret.AddResult(targetWorksheet.Range(targetWorksheet.Cells(1, 9), targetWorksheet.Cells(targetWorksheet.Cells.Rows.CountLarge, targetWorksheet.Cells.Columns.CountLarge)).Locked)	'I列以降にロックが設定されている
+				ret.AddResult(targetWorksheet.Range(targetWorksheet.Cells(20, 1), targetWorksheet.Cells(targetWorksheet.Cells.Rows.CountLarge, targetWorksheet.Cells.Columns.CountLarge)).Locked)	'２０行目以降にロックが設定されている
 
 				'シート保護
 				ret.AddResult(targetWorksheet.ProtectContents)												'シートが保護されている

@@ -15,17 +15,17 @@ Public Class Q2_03
 			If sheetNum > 0 Then
 
 				Dim targetWorksheet As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNum)
-				Dim fc1count = targetWorksheet("C4:C40").FormatConditions.Count
-				Dim fc2count = targetWorksheet("E4:E40").FormatConditions.Count
+				Dim fc1count = targetWorksheet.Range("C4:C40").FormatConditions.Count
+				Dim fc2count = targetWorksheet.Range("E4:E40").FormatConditions.Count
 				' Each column and their union must report exactly one rule. Any extra rule on
 				' either column fails the task.
-				Dim fc3count = targetWorksheet("C4:C40,E4:E40").FormatConditions.Count
+				Dim fc3count = targetWorksheet.Range("C4:C40,E4:E40").FormatConditions.Count
 
 				If fc1count = 1 AndAlso fc2count = 1 AndAlso fc3count = 1 Then
 
-					Dim fc As FormatCondition = targetWorksheet("C4:C40").FormatConditions(1)
-					Dim fc2 As FormatCondition = targetWorksheet("E4:E40").FormatConditions(1)
-					Dim fc3 As FormatCondition = targetWorksheet("C4:C40,E4:E40").FormatConditions(1)
+					Dim fc As FormatCondition = targetWorksheet.Range("C4:C40").FormatConditions(1)
+					Dim fc2 As FormatCondition = targetWorksheet.Range("E4:E40").FormatConditions(1)
+					Dim fc3 As FormatCondition = targetWorksheet.Range("C4:C40,E4:E40").FormatConditions(1)
 
 					'数式
 					ret.AddResult(CompFormula(fc.Formula1, "=$H4>500000") OrElse CompFormula(fc.Formula1, "=500000<$H4"))
@@ -38,18 +38,18 @@ Public Class Q2_03
 					ret.AddResult(fc.Font.Italic = True AndAlso fc2.Font.Italic = True)
 
 					'セル範囲自体のフォントの色が変更されていない
-					ret.AddResult(CDbl(targetWorksheet("C4:C40").Font.Color) = 0 AndAlso CDbl(targetWorksheet("E4:E40").Font.Color) = 0)
+					ret.AddResult(CDbl(targetWorksheet.Range("C4:C40").Font.Color) = 0 AndAlso CDbl(targetWorksheet.Range("E4:E40").Font.Color) = 0)
 					'セル範囲自体に斜体が設定されていない
-					ret.AddResult(targetWorksheet("C4:C40").Font.Italic = False AndAlso targetWorksheet("E4:E40").Font.Italic = False)
+					ret.AddResult(targetWorksheet.Range("C4:C40").Font.Italic = False AndAlso targetWorksheet.Range("E4:E40").Font.Italic = False)
 
 					'[B4:B40]セル範囲に条件付き書式が設定されていない
-					ret.AddResult(CStr(targetWorksheet("B4:B40").FormatConditions.Count) = 0)
+					ret.AddResult(CStr(targetWorksheet.Range("B4:B40").FormatConditions.Count) = 0)
 					'[D4:D40]セル範囲に条件付き書式が設定されていない
-					ret.AddResult(CStr(targetWorksheet("D4:D40").FormatConditions.Count) = 0)
+					ret.AddResult(CStr(targetWorksheet.Range("D4:D40").FormatConditions.Count) = 0)
 					'[F4:F40]セル範囲に条件付き書式が設定されていない
-					ret.AddResult(CStr(targetWorksheet("F4:F40").FormatConditions.Count) = 0)
+					ret.AddResult(CStr(targetWorksheet.Range("F4:F40").FormatConditions.Count) = 0)
 					'[G4:G40]セル範囲に条件付き書式が設定されていない
-					ret.AddResult(CStr(targetWorksheet("G4:G40").FormatConditions.Count) = 0)
+					ret.AddResult(CStr(targetWorksheet.Range("G4:G40").FormatConditions.Count) = 0)
 
 				Else
 					ret.AddResult(False)

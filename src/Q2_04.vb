@@ -19,17 +19,17 @@ Public Class Q2_04
 				'[価格]の昇順、[型番]の降順で並べ替えるSORTBY関数の数式が入力されている
 
 				ret.AddResult(
-							  CompFormula(targetWorksheet("G4").Formula, "=SORTBY(販売品,販売品[価格],1,販売品[型番],-1)") OrElse
-							  CompFormula(targetWorksheet("G4").Formula, "=SORTBY(販売品,販売品[価格],,販売品[型番],-1)") OrElse
-							  CompFormula(targetWorksheet("G4").Formula, "=SORTBY(B4:E16,E4:E16,1,B4:B16,-1)") OrElse
-							  CompFormula(targetWorksheet("G4").Formula, "=SORTBY(B4:E16,E4:E16,,B4:B16,-1)")
+							  CompFormula(targetWorksheet.Range("G4").Formula, "=SORTBY(販売品,販売品[価格],1,販売品[型番],-1)") OrElse
+							  CompFormula(targetWorksheet.Range("G4").Formula, "=SORTBY(販売品,販売品[価格],,販売品[型番],-1)") OrElse
+							  CompFormula(targetWorksheet.Range("G4").Formula, "=SORTBY(B4:E16,E4:E16,1,B4:B16,-1)") OrElse
+							  CompFormula(targetWorksheet.Range("G4").Formula, "=SORTBY(B4:E16,E4:E16,,B4:B16,-1)")
 							 )
 
 				'周囲のセルに余計な入力がなく、見出しが残っている
-				ret.AddResult(targetWorksheet("F" & 4).Formula = "")	'F4セルの内容が "" である
-				ret.AddResult(targetWorksheet("G" & 5).Formula = "")
-				ret.AddResult(targetWorksheet("H" & 4).Formula = "")
-				ret.AddResult(targetWorksheet("G" & 3).Formula = "型番")
+				ret.AddResult(targetWorksheet.Range("F" & 4).Formula = "")	'F4セルの内容が "" である
+				ret.AddResult(targetWorksheet.Range("G" & 5).Formula = "")
+				ret.AddResult(targetWorksheet.Range("H" & 4).Formula = "")
+				ret.AddResult(targetWorksheet.Range("G" & 3).Formula = "型番")
 			Else
 				ret.AddResult(False)
 			End If

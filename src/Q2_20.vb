@@ -41,7 +41,7 @@ Public Class Q2_20
                         Dim shape As Microsoft.Office.Interop.Excel.Shape = ssheet.Shapes.Item(i)
                         If shape.Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
                             chartCount += 1
-                            Dim chartsheet As Chart = ssheet.ChartObjects(i).Chart
+                            Dim chartsheet As Chart = ssheet.ChartObjects(chartCount).Chart
                             ' Only the legend field buttons may be shown. The axis, value and
                             ' report filter buttons must be hidden.
                             If chartsheet.ShowReportFilterFieldButtons = False _

@@ -54,7 +54,7 @@ Public Class Q3_07
                     Dim pf As Excel.PivotField = pt.PivotFields(3)
                     result.AddResult(pf.Orientation = Excel.XlPivotFieldOrientation.xlPageField)
 
-                    'フィルターボタン以外のフィールドボタンが表示されていないこと（手動）
+                    'レポートフィルターと凡例のフィールドボタンだけが表示されていないこと（手動）
                     result.AddResult(
                     Not cht.ShowReportFilterFieldButtons AndAlso
                     Not cht.ShowLegendFieldButtons AndAlso

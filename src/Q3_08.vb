@@ -47,7 +47,7 @@ Public Class Q3_08
                                 '凡例が表示されている
                                 result.AddResult(cht.HasLegend)
 
-                                'スタイルが８に設定されている（手動）
+                                'スタイルが既定のスタイル1のまま
                                 result.AddResult(cht.ChartStyle = 201)
 
                                 '種類が集合縦棒に設定されている
@@ -60,13 +60,13 @@ Public Class Q3_08
                                 result.AddResult(pt.TableRange1.Column = 1)
 
                                 '四半期を軸項目に配置している
-                                result.AddResult(cht.Axes(Excel.XlAxisType.xlCategory))
+                                result.AddResult(cht.HasAxis(Excel.XlAxisType.xlCategory))
 
                                 'データ系列の生成方向が行である
-                                result.AddResult(Not cht.Axes(Excel.XlAxisType.xlSeriesAxis))
+                                result.AddResult(Not cht.HasAxis(Excel.XlAxisType.xlSeriesAxis))
 
                                 '表示されているデータ系列にデータラベルが表示されている
-                                result.AddResult(cht.Axes(Excel.XlAxisType.xlValue))
+                                result.AddResult(cht.HasAxis(Excel.XlAxisType.xlValue))
 
                                 For Each sc2 As Excel.Series In sc
                                     Dim dl As Excel.DataLabels = sc2.DataLabels

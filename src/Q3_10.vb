@@ -24,11 +24,12 @@ Public Class Q3_10
             Dim judgeFlg As Boolean = True
             For cnt As Integer = 1 To book.VBProject.VBComponents.Count
                 With book.VBProject.VBComponents.Item(cnt).CodeModule
-                    Dim strStartLine = 9
-                    Dim kind As VBIDE.vbext_ProcKind = Nothing
-                    If .ProcOfLine(strStartLine, kind) = "売上降順" Then
-                        judgeFlg = False
-                    End If
+                    For strStartLine As Integer = 1 To .CountOfLines
+                        Dim kind As VBIDE.vbext_ProcKind = Nothing
+                        If .ProcOfLine(strStartLine, kind) = "売上降順" Then
+                            judgeFlg = False
+                        End If
+                    Next
                 End With
             Next
             result.AddResult(judgeFlg)

@@ -155,6 +155,8 @@ Public Class Q3_18
                             ' 13 is 9 field checks, plus 1 data field, plus 2 header cells, plus 1
                             ' month grouping. Exit For stops at the first table that passes.
                             If correctSettingNum = 13 Then
+                                ' The failures of the tables before it are dropped.
+                                result = New clsResult
                                 result.AddResult(True)
                                 Exit For
                             Else

@@ -20,7 +20,7 @@ Public Class Q3_19
 
                 ' Value is the stored cell value, not the displayed text, so the number format
                 ' alone cannot make this pass.
-                result.AddResult(Math.Round(CDbl(sheet("H5").Value), 4) = 923.0769)
+                result.AddResult(Math.Round(CDbl(sheet.Range("H5").Value), 4) = 923.0769)
             Else
                 result.AddResult(False)
             End If

@@ -20,7 +20,7 @@ Public Class Q3_25
             oResult.AddResult(2 = oWatches.Count)
             Dim sAddr() As String = {"$C$10", "$D$10"}
             For i = 0 To 1
-                Dim rangeW As Excel.Range = CType(oWatches.Item(i).Source, Excel.Range)
+                Dim rangeW As Excel.Range = CType(oWatches.Item(i + 1).Source, Excel.Range)
                 oResult.AddResult("売上グラフ" = rangeW.Worksheet.Name())
                 oResult.AddResult("mogi3-project5.xlsx" = CType(rangeW.Worksheet.Parent, Excel.Workbook).Name OrElse
                                   "mogi3-25.xlsx" = CType(rangeW.Worksheet.Parent, Excel.Workbook).Name)

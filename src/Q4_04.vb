@@ -31,21 +31,21 @@ Public Class Q4_04
                 ' Formula returns a constant as its text, so any content counts as filled.
                 For row As Integer = 4 To 14
                     If row = 4 Then
-                        result.AddResult(CStr(wsData("B" & row).Formula) = String.Empty)
-                        result.AddResult(CStr(wsData("C" & row).Formula) <> String.Empty)
-                        result.AddResult(CStr(wsData("D" & row).Formula) <> String.Empty)
-                        result.AddResult(CStr(wsData("E" & row).Formula) <> String.Empty)
+                        result.AddResult(CStr(wsData.Range("B" & row).Formula) = String.Empty)
+                        result.AddResult(CStr(wsData.Range("C" & row).Formula) <> String.Empty)
+                        result.AddResult(CStr(wsData.Range("D" & row).Formula) <> String.Empty)
+                        result.AddResult(CStr(wsData.Range("E" & row).Formula) <> String.Empty)
                     Else
                         If row = 14 Then
-                            result.AddResult(CStr(wsData("B" & row).Formula) = String.Empty)
-                            result.AddResult(CStr(wsData("C" & row).Formula) = String.Empty)
-                            result.AddResult(CStr(wsData("D" & row).Formula) = String.Empty)
-                            result.AddResult(CStr(wsData("E" & row).Formula) = String.Empty)
+                            result.AddResult(CStr(wsData.Range("B" & row).Formula) = String.Empty)
+                            result.AddResult(CStr(wsData.Range("C" & row).Formula) = String.Empty)
+                            result.AddResult(CStr(wsData.Range("D" & row).Formula) = String.Empty)
+                            result.AddResult(CStr(wsData.Range("E" & row).Formula) = String.Empty)
                         Else
-                            result.AddResult(CStr(wsData("B" & row).Formula) <> String.Empty)
-                            result.AddResult(CStr(wsData("C" & row).Formula) <> String.Empty)
-                            result.AddResult(CStr(wsData("D" & row).Formula) <> String.Empty)
-                            result.AddResult(CStr(wsData("E" & row).Formula) <> String.Empty)
+                            result.AddResult(CStr(wsData.Range("B" & row).Formula) <> String.Empty)
+                            result.AddResult(CStr(wsData.Range("C" & row).Formula) <> String.Empty)
+                            result.AddResult(CStr(wsData.Range("D" & row).Formula) <> String.Empty)
+                            result.AddResult(CStr(wsData.Range("E" & row).Formula) <> String.Empty)
                         End If
                     End If
                 Next row

@@ -36,10 +36,10 @@ Public Class Q4_07
                     Dim fMc As PivotField = pivot.PivotFields("消費税")
                     Dim f消費税 As PivotField = pivot.PivotFields("税込代金")
 
-                    ' Only 利用区分 may be a row field, and only the summed 税込代金 may be a data field.
-                    ' Every other source field must be left out of the layout.
+                    ' 利用区分 must be the row field, 利用日 the column field, and only the summed 税込代金 a
+                    ' data field. Every other source field must be left out of the layout.
                     result.AddResult(f消費税込.Orientation = XlPivotFieldOrientation.xlDataField)
-                    result.AddResult(f利用日.Orientation = XlPivotFieldOrientation.xlHidden)
+                    result.AddResult(f利用日.Orientation = XlPivotFieldOrientation.xlColumnField)
                     result.AddResult(f会員No.Orientation = XlPivotFieldOrientation.xlHidden)
                     result.AddResult(f氏名.Orientation = XlPivotFieldOrientation.xlHidden)
                     result.AddResult(f利用店舗.Orientation = XlPivotFieldOrientation.xlHidden)

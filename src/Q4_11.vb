@@ -28,10 +28,10 @@ Public Class Q4_11
                     Dim chartCount As Integer = 0
                     Dim pivotFieldCount As Integer = 0
                     For Each s As Shape In targetSheet.Shapes
-                        ' The count restarts for every shape, so the final check uses the value
-                        ' left by the last shape visited.
-                        pivotFieldCount = 0
                         If s.Type = MsoShapeType.msoChart Then
+                            ' The count restarts for every chart, so the final check uses the value
+                            ' left by the last chart visited.
+                            pivotFieldCount = 0
                             chartCount += 1
                             ' A chart that is not based on a pivot table has no PivotLayout, so
                             ' the line that reads its pivot table throws and the task fails.

@@ -31,7 +31,7 @@ Public Class Q4_13 : Inherits Q4Base
                     Dim _FiPoint As String = "F" & i
                     ' Text is the displayed value, so the price must show with its separator, e.g.
                     ' "4,000", not 4000.
-                    Dim _productValue As String = CStr(productSheet(_BiPoint).Text).Trim & CStr(productSheet(_CiPoint).Text).Trim & CStr(productSheet(_DiPoint).Text).Trim & CStr(productSheet(_EiPoint).Text).Trim & CStr(productSheet(_FiPoint).Text).Trim
+                    Dim _productValue As String = CStr(productSheet.Range(_BiPoint).Text).Trim & CStr(productSheet.Range(_CiPoint).Text).Trim & CStr(productSheet.Range(_DiPoint).Text).Trim & CStr(productSheet.Range(_EiPoint).Text).Trim & CStr(productSheet.Range(_FiPoint).Text).Trim
                     _Result.AddResult(_productValue = tstr(i - 4))
                 Next
             Else

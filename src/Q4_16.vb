@@ -21,7 +21,7 @@ Public Class Q4_16 : Inherits Q4Base
                 For a = 4 To 103
                     _Cell = "B" & a
                     ' A formula or non-numeric text makes CInt throw, which fails the whole check.
-                    _Result.AddResult(CInt(_Sheet(_Cell).Formula) = _data)
+                    _Result.AddResult(CInt(_Sheet.Range(_Cell).Formula) = _data)
                     _data += 1
                 Next
 

@@ -25,8 +25,8 @@ Public Class Q4_25
                 Dim countPageChart As Integer = 0
                 Dim mainPivotTable As Excel.PivotTable = Nothing
                 For Each obj As Excel.Shape In mySheet.Shapes
-                    Dim ch As Excel.Chart = CType(obj.OLEFormat.Object, Excel.ChartObject).Chart
                     If obj.Type = MsoShapeType.msoChart Then
+                        Dim ch As Excel.Chart = CType(obj.OLEFormat.Object, Excel.ChartObject).Chart
                         countPageChart += 1
                         mainPivotTable = ch.PivotLayout.PivotTable
                         ' チャートのデータソース範囲の確認

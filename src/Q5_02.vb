@@ -30,6 +30,8 @@ Public Class Q5_02
                     result.AddResult(CDbl(color.Color) = RGB(252, 228, 214))
                     result.AddResult(databar.BarBorder.Type = Excel.XlDataBarBorderType.xlDataBarBorderSolid)
                     result.AddResult(CDbl(border.Color) = RGB(255, 192, 0))
+                Else
+                    result.AddResult(False)
                 End If
 
                 ' The cells above, right and left of the range must carry no rule, which catches a

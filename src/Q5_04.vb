@@ -15,13 +15,13 @@ Public Class Q5_04
                 Dim ws As Excel.Worksheet = Me._Excel.App.ActiveWorkbook.Sheets(idxSheet)
 
                 ' Either TODAY() or NOW() is accepted, since MONTH gives the same month for both.
-                result.AddResult(CompFormula(ws("D1").Formula, "=MONTH(TODAY())") OrElse
-                CompFormula(ws("D1").Formula, "=MONTH(NOW())"))
+                result.AddResult(CompFormula(ws.Range("D1").Formula, "=MONTH(TODAY())") OrElse
+                CompFormula(ws.Range("D1").Formula, "=MONTH(NOW())"))
 
                 ' E1 must show the label exactly, and C1 and D2 around D1 must stay empty.
-                result.AddResult(CStr(ws("E1").Text) = "月現在")
-                result.AddResult(CStr(ws("C1").Text) = "")
-                result.AddResult(CStr(ws("D2").Text) = "")
+                result.AddResult(CStr(ws.Range("E1").Text) = "月現在")
+                result.AddResult(CStr(ws.Range("C1").Text) = "")
+                result.AddResult(CStr(ws.Range("D2").Text) = "")
             Else
                 result.AddResult(False)
             End If

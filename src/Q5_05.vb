@@ -16,16 +16,16 @@ Public Class Q5_05
 
                 ' Each cell of I4:I30 is checked on its own, adding 27 results.
                 For i = 4 To 30
-                    result.AddResult(CStr(ws("I" & i).NumberFormat) = "_-\$* #,##0.00_ ;_-\$* -#,##0.00 ;_-\$* ""-""??_ ;_-@_ ")
+                    result.AddResult(CStr(ws.Range("I" & i).NumberFormat) = "_-\$* #,##0.00_ ;_-\$* -#,##0.00 ;_-\$* ""-""??_ ;_-@_ ")
                 Next
                 If result.IsRight Then
                     ' For a multi-cell range Excel returns Null when the cells' formats differ.
                     ' CStr then throws and the catch marks the task wrong.
-                    result.AddResult(CStr(ws("H4:H30").NumberFormat) = "_($* #,##0_);_($* (#,##0);_($* ""-""_);_(@_)")
-                    result.AddResult(CStr(ws("G4:G30").NumberFormat) = "_($* #,##0_);_($* (#,##0);_($* ""-""_);_(@_)")
-                    result.AddResult(CStr(ws("J4:J30").NumberFormat) = "General")
+                    result.AddResult(CStr(ws.Range("H4:H30").NumberFormat) = "_($* #,##0_);_($* (#,##0);_($* ""-""_);_(@_)")
+                    result.AddResult(CStr(ws.Range("G4:G30").NumberFormat) = "_($* #,##0_);_($* (#,##0);_($* ""-""_);_(@_)")
+                    result.AddResult(CStr(ws.Range("J4:J30").NumberFormat) = "General")
                     ' I31 must stay General, so the new format must end at row 30.
-                    result.AddResult(CStr(ws("I31").NumberFormat) = "General")
+                    result.AddResult(CStr(ws.Range("I31").NumberFormat) = "General")
                 End If
             Else
                 result.AddResult(False)

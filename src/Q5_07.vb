@@ -27,7 +27,7 @@ Public Class Q5_07
                             '** グラフあり
 
                             chartNo += 1
-                            Dim chartObj As Excel.ChartObject = sheet.ChartObjects(i)
+                            Dim chartObj As Excel.ChartObject = sheet.ChartObjects(chartNo)
                             chart = chartObj.Chart
                             Dim sc As Excel.SeriesCollection = chart.SeriesCollection
                             Dim xmlDoc As New System.Xml.XmlDocument

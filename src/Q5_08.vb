@@ -20,11 +20,11 @@ Public Class Q5_08
                 For i = 4 To 7
                     ' Formula goes through CInt, so the cell must hold a plain number. A formula
                     ' string fails the conversion and is caught as wrong.
-                    result.AddResult(CInt(ws("C" & i).Formula) = val)
+                    result.AddResult(CInt(ws.Range("C" & i).Formula) = val)
                     val = val * 1.2
                 Next
                 ' C8 must be empty with no bottom border. -4142 is xlLineStyleNone.
-                result.AddResult(CStr(ws("C8").Value) = "" AndAlso CInt(ws("C8").Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle) = -4142)
+                result.AddResult(CStr(ws.Range("C8").Value) = "" AndAlso CInt(ws.Range("C8").Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle) = -4142)
             Else
                 result.AddResult(False)
             End If

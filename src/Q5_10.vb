@@ -42,7 +42,7 @@ Public Class Q5_10
                 Dim gCell As String = "G" & i
                 Dim hCell As String = "H" & i
                 ' 行の情報を取得
-                Dim current As String = sheet(bCell).Text.Trim & sheet(cCell).Text.Trim & sheet(dCell).Text.Trim & sheet(eCell).Text.Trim & sheet(fCell).Text.Trim & sheet(gCell).Text.Trim & sheet(hCell).Text.Trim
+                Dim current As String = sheet.Range(bCell).Text.Trim & sheet.Range(cCell).Text.Trim & sheet.Range(dCell).Text.Trim & sheet.Range(eCell).Text.Trim & sheet.Range(fCell).Text.Trim & sheet.Range(gCell).Text.Trim & sheet.Range(hCell).Text.Trim
                 ' すでに同じ行の情報があればNG
                 If currentList.Contains(current) Then
                     ' A repeated row, including two fully blank rows that both join to an empty
@@ -65,49 +65,49 @@ Public Class Q5_10
 
             ' セルを採点
             res.AddResult(
-                sheet("B4").Text = "プレゼンテーション技法　初級" _
-                AndAlso sheet("B5").Text = "プレゼンテーション技法　中級" _
-                AndAlso sheet("B6").Text = "自己才能開拓" _
-                AndAlso sheet("B7").Text = "現代社会　流通・経済を知る" _
-                AndAlso sheet("B8").Text = "ビジネスのためのセルフマネジメント" _
-                AndAlso sheet("B9").Text = "発想の転換" _
-                AndAlso sheet("B10").Text = "社会の構造と経済の仕組み" _
-                AndAlso sheet("B11").Text = "新解釈・枕草子" _
-                AndAlso sheet("B12").Text = "徒然草に学ぶ" _
-                AndAlso sheet("B13").Text = "読んでもらえる本の書き方" _
-                AndAlso sheet("B14").Text = "雅楽の世界" _
-                AndAlso sheet("B15").Text = "短歌の心" _
-                AndAlso sheet("B16").Text = "イタリアワインの歴史" _
-                AndAlso sheet("B17").Text = "基本の和食" _
-                AndAlso sheet("B18").Text = "基本のイタリアン" _
-                AndAlso sheet("B19").Text = "家庭で作る懐石料理" _
-                AndAlso sheet("B20").Text = "蕎麦を打つ" _
-                AndAlso sheet("B21").Text = "初めてのパン作り" _
-                AndAlso sheet("B22").Text = "パッチワーク" _
-                AndAlso sheet("B23").Text = "家庭で楽しむガーデニング" _
-                OrElse sheet("B4").Text = "プレゼンテーション技法　中級" _
-                AndAlso sheet("B5").Text = "自己才能開拓" _
-                AndAlso sheet("B6").Text = "現代社会　流通・経済を知る" _
-                AndAlso sheet("B7").Text = "ビジネスのためのセルフマネジメント" _
-                AndAlso sheet("B8").Text = "発想の転換" _
-                AndAlso sheet("B9").Text = "社会の構造と経済の仕組み" _
-                AndAlso sheet("B10").Text = "プレゼンテーション技法　初級" _
-                AndAlso sheet("B11").Text = "新解釈・枕草子" _
-                AndAlso sheet("B12").Text = "徒然草に学ぶ" _
-                AndAlso sheet("B13").Text = "読んでもらえる本の書き方" _
-                AndAlso sheet("B14").Text = "雅楽の世界" _
-                AndAlso sheet("B15").Text = "短歌の心" _
-                AndAlso sheet("B16").Text = "イタリアワインの歴史" _
-                AndAlso sheet("B17").Text = "基本の和食" _
-                AndAlso sheet("B18").Text = "基本のイタリアン" _
-                AndAlso sheet("B19").Text = "家庭で作る懐石料理" _
-                AndAlso sheet("B20").Text = "蕎麦を打つ" _
-                AndAlso sheet("B21").Text = "初めてのパン作り" _
-                AndAlso sheet("B22").Text = "パッチワーク" _
-                AndAlso sheet("B23").Text = "家庭で楽しむガーデニング"
+                sheet.Range("B4").Text = "プレゼンテーション技法　初級" _
+                AndAlso sheet.Range("B5").Text = "プレゼンテーション技法　中級" _
+                AndAlso sheet.Range("B6").Text = "自己才能開拓" _
+                AndAlso sheet.Range("B7").Text = "現代社会　流通・経済を知る" _
+                AndAlso sheet.Range("B8").Text = "ビジネスのためのセルフマネジメント" _
+                AndAlso sheet.Range("B9").Text = "発想の転換" _
+                AndAlso sheet.Range("B10").Text = "社会の構造と経済の仕組み" _
+                AndAlso sheet.Range("B11").Text = "新解釈・枕草子" _
+                AndAlso sheet.Range("B12").Text = "徒然草に学ぶ" _
+                AndAlso sheet.Range("B13").Text = "読んでもらえる本の書き方" _
+                AndAlso sheet.Range("B14").Text = "雅楽の世界" _
+                AndAlso sheet.Range("B15").Text = "短歌の心" _
+                AndAlso sheet.Range("B16").Text = "イタリアワインの歴史" _
+                AndAlso sheet.Range("B17").Text = "基本の和食" _
+                AndAlso sheet.Range("B18").Text = "基本のイタリアン" _
+                AndAlso sheet.Range("B19").Text = "家庭で作る懐石料理" _
+                AndAlso sheet.Range("B20").Text = "蕎麦を打つ" _
+                AndAlso sheet.Range("B21").Text = "初めてのパン作り" _
+                AndAlso sheet.Range("B22").Text = "パッチワーク" _
+                AndAlso sheet.Range("B23").Text = "家庭で楽しむガーデニング" _
+                OrElse sheet.Range("B4").Text = "プレゼンテーション技法　中級" _
+                AndAlso sheet.Range("B5").Text = "自己才能開拓" _
+                AndAlso sheet.Range("B6").Text = "現代社会　流通・経済を知る" _
+                AndAlso sheet.Range("B7").Text = "ビジネスのためのセルフマネジメント" _
+                AndAlso sheet.Range("B8").Text = "発想の転換" _
+                AndAlso sheet.Range("B9").Text = "社会の構造と経済の仕組み" _
+                AndAlso sheet.Range("B10").Text = "プレゼンテーション技法　初級" _
+                AndAlso sheet.Range("B11").Text = "新解釈・枕草子" _
+                AndAlso sheet.Range("B12").Text = "徒然草に学ぶ" _
+                AndAlso sheet.Range("B13").Text = "読んでもらえる本の書き方" _
+                AndAlso sheet.Range("B14").Text = "雅楽の世界" _
+                AndAlso sheet.Range("B15").Text = "短歌の心" _
+                AndAlso sheet.Range("B16").Text = "イタリアワインの歴史" _
+                AndAlso sheet.Range("B17").Text = "基本の和食" _
+                AndAlso sheet.Range("B18").Text = "基本のイタリアン" _
+                AndAlso sheet.Range("B19").Text = "家庭で作る懐石料理" _
+                AndAlso sheet.Range("B20").Text = "蕎麦を打つ" _
+                AndAlso sheet.Range("B21").Text = "初めてのパン作り" _
+                AndAlso sheet.Range("B22").Text = "パッチワーク" _
+                AndAlso sheet.Range("B23").Text = "家庭で楽しむガーデニング"
                 )
             ' B24 must stay empty, so no row was pushed or pasted below the table.
-            res.AddResult(sheet("B24").Text = "")
+            res.AddResult(sheet.Range("B24").Text = "")
 
         Catch ex As Exception
             ' Any COM or indexing error counts as a fail rather than aborting grading.

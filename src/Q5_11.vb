@@ -47,9 +47,9 @@ Public Class Q5_11
                     ' After spaces are removed and the formula is split on commas, the first piece
                     ' still carries the function prefix and the last still carries ")". Too few
                     ' arguments makes a later index throw, and the Catch records a fail.
-                    Dim treated As String() = Split(sheet("K" & i).Formula.Replace(" ", ""), ",")
+                    Dim treated As String() = Split(sheet.Range("K" & i).Formula.Replace(" ", ""), ",")
 
-                    If clsOfficeQuest.BeginWith(sheet("K" & i).Formula, "=HLOOKUP(") Then
+                    If clsOfficeQuest.BeginWith(sheet.Range("K" & i).Formula, "=HLOOKUP(") Then
                         res.AddResult(lookValueA1.Contains((treated(0).Replace("=HLOOKUP(", ""))))
                         res.AddResult(tableArrayA1.Contains(treated(1)))
                         ' The row index is 2, and ")" is allowed when it is the last argument.
@@ -69,7 +69,7 @@ Public Class Q5_11
                             res.AddResult(valid)
                         End If
 
-                    ElseIf clsOfficeQuest.BeginWith(sheet("K" & i).Formula, "=XLOOKUP(") Then
+                    ElseIf clsOfficeQuest.BeginWith(sheet.Range("K" & i).Formula, "=XLOOKUP(") Then
 
                         res.AddResult(lookValueA2.Contains(treated(0).Replace("=XLOOKUP(", "")))
                         res.AddResult(lookupArrayA2.Contains(treated(1)))
@@ -89,21 +89,21 @@ Public Class Q5_11
                     End If
 
                     '「K」にエラー表示がないことを確認
-                    res.AddResult(sheet("K" & i).Text <> "#VALUE!" AndAlso sheet("K" & i).Text <> "#NAME?" AndAlso sheet("K" & i).Text <> "#N/A")
+                    res.AddResult(sheet.Range("K" & i).Text <> "#VALUE!" AndAlso sheet.Range("K" & i).Text <> "#NAME?" AndAlso sheet.Range("K" & i).Text <> "#N/A")
 
                     ' The lookup must sit only in K, not in the neighbouring J or L.
                     res.AddResult(
-                        Not BeginWith(sheet("J" & i).Formula, "=HLOOKUP") _
-                        AndAlso Not BeginWith(sheet("J" & i).Formula, "=XLOOKUP") _
-                        AndAlso Not BeginWith(sheet("L" & i).Formula, "=HLOOKUP") _
-                        AndAlso Not BeginWith(sheet("L" & i).Formula, "=XLOOKUP")
+                        Not BeginWith(sheet.Range("J" & i).Formula, "=HLOOKUP") _
+                        AndAlso Not BeginWith(sheet.Range("J" & i).Formula, "=XLOOKUP") _
+                        AndAlso Not BeginWith(sheet.Range("L" & i).Formula, "=HLOOKUP") _
+                        AndAlso Not BeginWith(sheet.Range("L" & i).Formula, "=XLOOKUP")
                         )
 
                 Next
                 ' J7 must keep its original ratio formula.
-                res.AddResult(sheet("J7").Formula = "=[@後期売上]/[@前期売上]")
+                res.AddResult(sheet.Range("J7").Formula = "=[@後期売上]/[@前期売上]")
                 ' An empty K27 shows the formula was not filled past the table.
-                res.AddResult(sheet("K27").Formula = "")
+                res.AddResult(sheet.Range("K27").Formula = "")
             End If
 
 

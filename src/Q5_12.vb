@@ -25,7 +25,7 @@ Public Class Q5_12
             Dim sheet As Excel.Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNo)
 
             ' Spaces are removed so that spacing differences still compare equal.
-            Dim kouki_formula As String = sheet("D3").Formula.Replace(" ", "")
+            Dim kouki_formula As String = sheet.Range("D3").Formula.Replace(" ", "")
 
             If sheetNo > 0 Then
                 ' Structured or A1 references are accepted with either function. AVERAGEIFS takes
@@ -41,8 +41,8 @@ Public Class Q5_12
             End If
 
             ' D4,E3セルの内容は空であること
-            res.AddResult(sheet("D4").Formula.Replace(" ", "") = "")
-            res.AddResult(sheet("E3").Formula.Replace(" ", "") = "")
+            res.AddResult(sheet.Range("D4").Formula.Replace(" ", "") = "")
+            res.AddResult(sheet.Range("E3").Formula.Replace(" ", "") = "")
 
         Catch ex As Exception
             logger.Warn("QE03")

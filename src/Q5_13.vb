@@ -42,9 +42,8 @@ Public Class Q5_13
                 result.AddResult(goukeitenField.Orientation = XlPivotFieldOrientation.xlHidden)
                 result.AddResult(jikaiField.Orientation = XlPivotFieldOrientation.xlHidden)
                 result.AddResult(table.RowFields.item(1).caption = "職業" AndAlso table.RowFields.count = 1)
-                ' The collection read through Item must hold exactly one field, and its caption
-                ' must be 区分.
-                result.AddResult(table.Item.item(1).caption = "区分" AndAlso table.Item.count = 1)
+                ' The column fields must hold exactly one field, and its caption must be 区分.
+                result.AddResult(table.ColumnFields.item(1).caption = "区分" AndAlso table.ColumnFields.count = 1)
                 result.AddResult(table.DataFields.item(1).caption = "個数 / 回答No." AndAlso table.DataFields.count = 1)
                 ' These compare cell counts of the column and row areas, so adding or removing an
                 ' item changes them.

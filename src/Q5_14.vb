@@ -35,7 +35,7 @@ Public Class Q5_14
                     result.AddResult(oChart.ChartStyle = 210)
                     Dim pt As PivotTable = CType(shSheet.PivotTables(1), PivotTable)
                     result.AddResult(shSheet.PivotTables(1).RowFields.item(1).caption = "満足度回答" AndAlso pt.RowFields.count = 1)
-                    result.AddResult(pt.Item.item(1).caption = "職業" AndAlso pt.Item.count = 1)
+                    result.AddResult(pt.ColumnFields.item(1).caption = "職業" AndAlso pt.ColumnFields.count = 1)
 
                     Dim xmlDoc As XmlDocument = New XmlDocument()
                     Dim xmlChartDoc As XmlDocument = New XmlDocument()

@@ -618,10 +618,10 @@ Public MustInherit Class clsExcelQuest
                     If IsDBNull(object1) Or IsDBNull(object2) Then
                         rst.AddResult(False)
                     Else
-                        If object1TypeFlag And object2TypeFlag Then
+                        If Not object1TypeFlag And Not object2TypeFlag Then
                             rst.AddResult(True)
                         Else
-                            If object1TypeFlag Or object2TypeFlag Then
+                            If object1TypeFlag Xor object2TypeFlag Then
                                 rst.AddResult(False)
                             Else
                                 rst.AddResult(CBool(object1.AlertStyle = object2.AlertStyle))

@@ -1,8 +1,13 @@
-' Stands in for Microsoft.Office.Core (office.dll): command bars and MsoShapeType.
+' Stands in for Microsoft.Office.Core (office.dll): command bars, MsoShapeType and MsoTextOrientation.
 Namespace Microsoft.Office.Core
 
     Public Enum MsoShapeType
         msoChart = 3
+        msoTextBox = 17
+    End Enum
+
+    Public Enum MsoTextOrientation
+        msoTextOrientationHorizontal = 1
     End Enum
 
     ' A bar per name, made (not visible) on first use.

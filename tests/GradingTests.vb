@@ -101,6 +101,67 @@ Public Class GradingTests
         Assert.False(Grade(2, 5, Sub(app) Return))
     End Sub
 
+    ''' <summary>
+    ''' Q1_25 and Q3_25 read the watches, which count from 1 as Excel's collections do.
+    ''' </summary>
+    <Fact>
+    Public Sub WatchWindowTasks()
+        Dim salesTarget = Sub(app As Excel.Application, watched As String)
+                              app.Watches.Add(Sheet(app, "担当者別集計").Range(watched))
+                              Sheet(app, "販売店別売上").Range("F4").Value = 6000
+                          End Sub
+        Assert.True(Grade(1, 25, Sub(app) salesTarget(app, "D7")))
+        Assert.False(Grade(1, 25, Sub(app) salesTarget(app, "D8")))
+        Dim watch = Sub(app As Excel.Application, cells As String())
+                        For Each cell In cells
+                            app.Watches.Add(Sheet(app, "売上グラフ").Range(cell))
+                        Next
+                    End Sub
+        Assert.True(Grade(3, 25, Sub(app) watch(app, {"D10", "C10"})))
+        Assert.False(Grade(3, 25, Sub(app) watch(app, {"C10", "E10"})))
+    End Sub
+
+    ''' <summary>
+    ''' A text box stands before the chart: Q2_24 takes the chart of its own shape, Q5_07 the n-th chart and its saved
+    ''' chartN.xml.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartTasksBehindATextBox()
+        Dim newChart = Function(ws As Excel.Worksheet) As Excel.Chart
+                           ws.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, 0, 0, 100, 20)
+                           Return DirectCast(ws.ChartObjects(), Excel.ChartObjects).Add().Chart
+                       End Function
+        Dim stacked = Sub(app As Excel.Application, title As Boolean)
+                          Dim chart = newChart(Sheet(app, "月別"))
+                          chart.ChartType = Excel.XlChartType.xl3DColumnStacked
+                          chart.HasLegend = True
+                          chart.HasTitle = title
+                      End Sub
+        Assert.True(Grade(2, 24, Sub(app) stacked(app, False)))
+        Assert.False(Grade(2, 24, Sub(app) stacked(app, True)))
+
+        Dim cache = Function(values As String()) String.Concat(values.Select(Function(v, i) $"<c:pt idx=""{i}""><c:v>{v}</c:v></c:pt>"))
+        Dim chartBook As String = Saved(5, "mogi5-project2.xlsx", ("xl/charts/chart1.xml", Function(x) "<c:chartSpace xmlns:c=""http://schemas.openxmlformats.org/drawingml/2006/chart""><c:chart><c:plotArea><c:bar3DChart><c:ser>" &
+            $"<c:tx><c:strRef><c:f>種類別!$B$3</c:f><c:strCache>{cache({"集計"})}</c:strCache></c:strRef></c:tx>" &
+            $"<c:cat><c:strRef><c:f>種類別!$A$4:$A$9</c:f><c:strCache>{cache({"吟醸酒", "純米酒", "大吟醸酒", "普通酒", "本醸造酒"})}</c:strCache></c:strRef></c:cat>" &
+            "</c:ser></c:bar3DChart></c:plotArea></c:chart></c:chartSpace>"))
+        Assert.True(Grade(5, 7, Sub(app) newChart(Sheet(app, "種類別")).ChartType = Excel.XlChartType.xl3DColumnClustered, chartBook))
+        Assert.False(Grade(5, 7, Sub(app) newChart(Sheet(app, "種類別")).ChartType = Excel.XlChartType.xlColumnClustered, chartBook))
+    End Sub
+
+    <Fact>
+    Public Sub Exam5DataBarTask()
+        Dim bar = Sub(app As Excel.Application, address As String)
+                      Dim dataBar As Excel.Databar = Sheet(app, "売上5月").Range(address).FormatConditions.AddDatabar()
+                      dataBar.BarFillType = Excel.XlDataBarFillType.xlDataBarFillSolid
+                      dataBar.BarColor.Color = RGB(252, 228, 214)
+                      dataBar.BarBorder.Type = Excel.XlDataBarBorderType.xlDataBarBorderSolid
+                      dataBar.BarBorder.Color.Color = RGB(255, 192, 0)
+                  End Sub
+        Assert.True(Grade(5, 2, Sub(app) bar(app, "L4:L100")))
+        Assert.False(Grade(5, 2, Sub(app) bar(app, "J4:J100")))
+    End Sub
+
     <Fact>
     Public Sub Exam5MinIfsTask()
         Assert.True(Grade(5, 22, Sub(app) Sheet(app, "商品").Range("H4").Formula = "=MINIFS(E4:E15,D4:D15,H3)"))
@@ -140,6 +201,21 @@ Public Class GradingTests
         comps.Add(1)
         comps.Add(1).CodeModule.AddFromString("  " & vbCrLf & "Sub B()" & vbCrLf & "End Sub")
         Assert.Equal({"Sub A()", "'", "    .Add2 Key:=Range(""A1""), Order:=xlAscending", "End Sub", "Sub B()", "End Sub"}, New MacroProbe().Lines(comps))
+    End Sub
+
+    ''' <summary>
+    ''' Two ranges' input rules are alike when neither has one, or when both have the same settings.
+    ''' </summary>
+    <Fact>
+    Public Sub CompValidationComparesTheRulesSettings()
+        Dim ws As Excel.Worksheet = New Excel.Application().Workbooks.Open(clsMosBase.GetExamFilePath(2, "mogi2-project1.xlsx")).Sheets(1)
+        Assert.True(clsExcelQuest.CompValidation(ws.Range("A1").Validation, ws.Range("A2").Validation))
+        ws.Range("A1").Validation.Add(Excel.XlDVType.xlValidateWholeNumber, Formula1:="1")
+        Assert.False(clsExcelQuest.CompValidation(ws.Range("A1").Validation, ws.Range("A2").Validation))
+        ws.Range("A2").Validation.Add(Excel.XlDVType.xlValidateWholeNumber, Formula1:="2")
+        Assert.False(clsExcelQuest.CompValidation(ws.Range("A1").Validation, ws.Range("A2").Validation))
+        ws.Range("A2").Validation.Formula1 = "1"
+        Assert.True(clsExcelQuest.CompValidation(ws.Range("A1").Validation, ws.Range("A2").Validation))
     End Sub
 
     <Fact>

@@ -14,6 +14,11 @@ Public Class PivotTests
         Return DirectCast(ws.PivotTables(), Excel.PivotTables).Add(source, destination)
     End Function
 
+    ' A shape that holds no chart, such as a user may leave beside a chart.
+    Private Shared Sub AddTextbox(ws As Excel.Worksheet)
+        ws.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, 0, 0, 100, 20)
+    End Sub
+
     Private Shared Function Sum(col As String) As Func(Of IEnumerable(Of Rec), Object)
         Return Function(rs) rs.Sum(Function(x) CDbl(x(col)))
     End Function
@@ -109,7 +114,8 @@ Public Class PivotTests
     End Sub
 
     ''' <summary>
-    ''' Q1_09: the sum of 利用時間 by 会員区分 (the source's fifth field) under a 3-D pie pivot chart, with no column field.
+    ''' Q1_09: the sum of 利用時間 by 会員区分 (the source's fifth field) under a 3-D pie pivot chart, with no column field;
+    ''' a text box stands before the chart.
     ''' </summary>
     <Fact>
     Public Sub PieChartPivotTask()
@@ -117,6 +123,7 @@ Public Class PivotTests
                         Dim ws = Sheet(app, "会員区分別集計"), pt = NewPivot(ws, Sheet(app, "2024年度利用状況").Range("B3:J207"), "A3")
                         pt.AddFields("会員区分", columnField)
                         pt.AddDataField(pt.PivotFields("利用時間"))
+                        AddTextbox(ws)
                         Dim chart As Excel.Chart = DirectCast(ws.ChartObjects(), Excel.ChartObjects).Add().Chart
                         chart.ChartType = Excel.XlChartType.xl3DPie
                         DirectCast(chart.SeriesCollection(), Excel.SeriesCollection).NewSeries()
@@ -127,8 +134,47 @@ Public Class PivotTests
     End Sub
 
     ''' <summary>
+    ''' Q2_11 and Q3_08: a pivot chart of a pivot table with row and column fields. Q2_11's chart stands behind a text
+    ''' box and has one series; Q3_08's shows its title, legend, axes and a data label on each customer's series.
+    ''' </summary>
+    <Fact>
+    Public Sub PivotChartTasks()
+        Dim sales = Sub(app As Excel.Application, type As Excel.XlChartType)
+                        Dim ws = Sheet(app, "売上"), pt = NewPivot(ws, "開催状況", "A3")
+                        pt.AddFields("区分", "地区")
+                        pt.AddDataField(pt.PivotFields("売上金額"))
+                        AddTextbox(ws)
+                        Dim chart As Excel.Chart = DirectCast(ws.ChartObjects(), Excel.ChartObjects).Add().Chart
+                        chart.ChartType = type
+                        DirectCast(chart.SeriesCollection(), Excel.SeriesCollection).NewSeries()
+                        chart.PivotLayout.PivotTable = pt
+                    End Sub
+        Assert.True(Grade(2, 11, Sub(app) sales(app, Excel.XlChartType.xlBarClustered)))
+        Assert.False(Grade(2, 11, Sub(app) sales(app, Excel.XlChartType.xlColumnClustered)))
+
+        Dim customers = Sub(app As Excel.Application, labels As Boolean)
+                            Dim ws = Sheet(app, "顧客別"), pt = NewPivot(ws, Sheet(app, "受注データ").Range("A3:H69"), "A3")
+                            pt.AddFields("四半期", "顧客名")
+                            pt.AddDataField(pt.PivotFields("金額"))
+                            Dim chart As Excel.Chart = DirectCast(ws.ChartObjects(), Excel.ChartObjects).Add().Chart
+                            chart.PivotLayout.PivotTable = pt
+                            chart.HasTitle = True
+                            chart.HasLegend = True
+                            chart.ChartColor = 17
+                            For Each customer As Excel.PivotItem In pt.PivotFields("顧客名").PivotItems()
+                                Dim series = DirectCast(chart.SeriesCollection(), Excel.SeriesCollection).NewSeries()
+                                series.Name = customer.Name
+                                series.HasDataLabels = labels
+                            Next
+                        End Sub
+        Assert.True(Grade(3, 8, Sub(app) customers(app, True)))
+        Assert.False(Grade(3, 8, Sub(app) customers(app, False)))
+    End Sub
+
+    ''' <summary>
     ''' Q2_20, Q4_06, Q4_11: a field lists its source column's values as items in ascending order; hiding some
-    ''' filters the pivot. The pivot chart's and pivot table's parts are as Excel's Save writes them.
+    ''' filters the pivot. The pivot chart's and pivot table's parts are as Excel's Save writes them; a text box
+    ''' stands before Q2_20's chart and after Q4_11's.
     ''' </summary>
     <Fact>
     Public Sub PivotItemsTasks()
@@ -137,6 +183,7 @@ Public Class PivotTests
                          pt.AddFields("学部", "学年")
                          pt.AddDataField(pt.PivotFields("模試得点"), "平均 / 模試得点", Excel.XlConsolidationFunction.xlAverage)
                          If hidden IsNot Nothing Then DirectCast(pt.PivotFields("学年"), Excel.PivotField).PivotItems(hidden).Visible = False
+                         AddTextbox(ws)
                          Dim chart As Excel.Chart = DirectCast(ws.ChartObjects(), Excel.ChartObjects).Add().Chart
                          chart.PivotLayout.PivotTable = pt
                          chart.ShowReportFilterFieldButtons = False
@@ -172,6 +219,7 @@ Public Class PivotTests
                         ws.Range("A1:B1").Value = {"店舗名", If(shown.Length = 1, shown(0), "(複数のアイテム)")}
                         shop.DataRange = ws.Range("B1")
                         DirectCast(ws.ChartObjects(), Excel.ChartObjects).Add().Chart.PivotLayout.PivotTable = pt
+                        AddTextbox(ws)
                     End Sub
         Dim pivotPart = Saved(4, "mogi4-project3.xlsm", ("xl/pivotTables/pivotTable1.xml", Function(x) $"<pivotTableDefinition xmlns=""{Main}""><pivotFields count=""9""/></pivotTableDefinition>"))
         Assert.True(Grade(4, 11, Sub(app) store(app, {"池袋店"}), pivotPart))
@@ -261,13 +309,14 @@ Public Class PivotTests
         Assert.True(Grade(5, 13, Sub(app) survey(app, "職業", "区分")))
         Assert.False(Grade(5, 13, Sub(app) survey(app, "区分", "職業")))
 
-        ' A row line per member plus the grand total, charted.
+        ' A row line per member plus the grand total, charted beside a text box.
         Dim members = Sub(app As Excel.Application, src As String)
                           Dim ws = Sheet(app, "集計グラフ"), pt = NewPivot(ws, Sheet(app, "利用明細").Range(src), "A3")
                           pt.AddFields("会員No.")
                           pt.AddDataField(pt.PivotFields("利用料金"))
                           LayOut(pt, Sheet(app, "利用明細").Range(src), {Field("会員No.")}, {("合計 / 利用料金", Sum("利用料金"))})
                           pt.PivotRowAxis.PivotLines.Count = pt.RowRange.Count - 1
+                          AddTextbox(ws)
                           DirectCast(ws.ChartObjects(), Excel.ChartObjects).Add().Chart.PivotLayout.PivotTable = pt
                       End Sub
         Assert.True(Grade(4, 25, Sub(app) members(app, "B3:F101")))
@@ -276,7 +325,7 @@ Public Class PivotTests
         ' 税込代金 by 利用区分 with 利用日 in groups of 20 days across; the grouping is in the saved pivot cache.
         Dim days = Sub(app As Excel.Application, firstGroup As String)
                        Dim ws = Sheet(app, "利用区分"), pt = NewPivot(ws, "利用履歴", "A3")
-                       pt.AddFields("利用区分")
+                       pt.AddFields("利用区分", "利用日")
                        pt.AddDataField(pt.PivotFields("税込代金"))
                        ws.Range("A3:F4").Value = New Object(,) {{"合計 / 税込代金", "列ラベル", "", "", "", ""},
                            {"行ラベル", firstGroup, "2024/5/21 - 2024/6/9", "2024/6/10 - 2024/6/29", "2024/6/30 - 2024/7/1", "総計"}}
@@ -286,7 +335,7 @@ Public Class PivotTests
         Assert.True(Grade(4, 7, Sub(app) days(app, "2024/5/1 - 2024/5/20"), byDays))
         Assert.False(Grade(4, 7, Sub(app) days(app, "2024/5/1 - 2024/5/10"), byDays))
 
-        ' On a new sheet, 月日 grouped by month into the field 月 (月日).
+        ' On a new sheet, 月日 grouped by month into the field 月 (月日); one such table passes even after one that fails.
         Dim months = Sub(app As Excel.Application, value As String)
                          Dim ws As Excel.Worksheet = app.ActiveWorkbook.Sheets.Add(), pt = NewPivot(ws, "売上", "A3")
                          pt.AddFields("月 (月日)")
@@ -296,14 +345,21 @@ Public Class PivotTests
                              pt.RowRange(i).Value = pt.RowRange(i).Value & "月"
                          Next
                      End Sub
+        Dim monthlyPivot = $"<pivotTableDefinition xmlns=""{Main}""><pivotFields count=""9""/>" &
+            "<dataFields count=""1""><dataField name=""合計 / 売上金額"" fld=""7""/></dataFields></pivotTableDefinition>"
+        Dim monthlyRels = "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships"">" &
+            "<Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/pivotCacheDefinition"" Target=""../pivotCache/pivotCacheDefinition1.xml""/></Relationships>"
         Dim monthly = Saved(3, "mogi3-project4.xlsx",
-            ("xl/pivotTables/pivotTable1.xml", Function(x) $"<pivotTableDefinition xmlns=""{Main}""><pivotFields count=""9""/>" &
-                "<dataFields count=""1""><dataField name=""合計 / 売上金額"" fld=""7""/></dataFields></pivotTableDefinition>"),
-            ("xl/pivotTables/_rels/pivotTable1.xml.rels", Function(x) "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships"">" &
-                "<Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/pivotCacheDefinition"" Target=""../pivotCache/pivotCacheDefinition1.xml""/></Relationships>"),
+            ("xl/pivotTables/pivotTable1.xml", Function(x) monthlyPivot), ("xl/pivotTables/_rels/pivotTable1.xml.rels", Function(x) monthlyRels),
+            ("xl/pivotTables/pivotTable2.xml", Function(x) monthlyPivot), ("xl/pivotTables/_rels/pivotTable2.xml.rels", Function(x) monthlyRels),
             ("xl/pivotCache/pivotCacheDefinition1.xml", Function(x) $"<pivotCacheDefinition xmlns=""{Main}""><cacheFields count=""9""><cacheField name=""月 (月日)"" databaseField=""0"">" &
                 "<fieldGroup base=""0""><rangePr groupBy=""months""/></fieldGroup></cacheField></cacheFields></pivotCacheDefinition>"))
         Assert.True(Grade(3, 18, Sub(app) months(app, "売上金額"), monthly))
         Assert.False(Grade(3, 18, Sub(app) months(app, "入場者計"), monthly))
+        ' Each new sheet goes before the one added last, so the failing table comes first.
+        Assert.True(Grade(3, 18, Sub(app)
+                                     months(app, "売上金額")
+                                     months(app, "入場者計")
+                                 End Sub, monthly))
     End Sub
 End Class

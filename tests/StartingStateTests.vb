@@ -43,7 +43,8 @@ Public Class StartingStateTests
     End Sub
 
     ''' <summary>
-    ''' Q3_10 deletes the macro that mogi3-project3.xlsm holds; Q4_15 records one beside the document modules Excel lists.
+    ''' Q3_10 deletes the macro that mogi3-project3.xlsm holds, wherever it stands; Q4_15 records one beside the document
+    ''' modules Excel lists.
     ''' </summary>
     <Fact>
     Public Sub MacrosAndDocumentModules()
@@ -52,6 +53,16 @@ Public Class StartingStateTests
                                                       .DeleteLines(1, .CountOfLines)
                                                   End With
                                               End Sub))
+        Assert.False(GradingTests.Grade(3, 10, Sub(app)
+                                                   Dim comps = app.ActiveWorkbook.VBProject.VBComponents
+                                                   Dim code As String
+                                                   With comps.Item("Module1").CodeModule
+                                                       code = .Lines(1, .CountOfLines)
+                                                       .DeleteLines(1, .CountOfLines)
+                                                   End With
+                                                   ' Moved to a new module behind a longer macro.
+                                                   comps.Add(1).CodeModule.AddFromString("Sub 準備()" & vbCrLf & String.Concat(Enumerable.Range(1, 9).Select(Function(i) $"    Range(""A{i}"").Select" & vbCrLf)) & "End Sub" & vbCrLf & code)
+                                               End Sub))
         Dim record = Sub(app As Excel.Application)
                          Dim module1 As VBIDE.VBComponent = app.ActiveWorkbook.VBProject.VBComponents.Add(1)
                          Assert.Equal("Module1", module1.Name)
