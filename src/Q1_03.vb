@@ -86,8 +86,8 @@ Public Class Q1_03
                 End If
                 ' Zero charts and more than one chart both end in a single failed result.
                 If (sheet.Shapes.Count > 0 AndAlso chartsCount = 1) Then
-                    ' Settings are read from the first shape and the first chart object, so they
-                    ' are checked only when the one chart is also the first shape on the sheet.
+                    ' Settings are read from the first shape and the first chart object, so the one
+                    ' chart must also be the first shape on the sheet.
                     If (sheet.Shapes.Item(1).Type = Microsoft.Office.Core.MsoShapeType.msoChart) Then
                         Dim chartObject As Microsoft.Office.Interop.Excel.ChartObject = sheet.ChartObjects(1)
                         Dim chart As Microsoft.Office.Interop.Excel.Chart = chartObject.Chart
@@ -102,6 +102,8 @@ Public Class Q1_03
                         r.AddResult(CType(chart.HasAxis(Microsoft.Office.Interop.Excel.XlAxisType.xlCategory, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary), Boolean))
                         r.AddResult(Not CType(chart.HasAxis(Microsoft.Office.Interop.Excel.XlAxisType.xlSeriesAxis, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary), Boolean))
                         r.AddResult(CType(chart.HasAxis(Microsoft.Office.Interop.Excel.XlAxisType.xlValue, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary), Boolean))
+                    Else
+                        r.AddResult(False)
                     End If
                 Else
                     r.AddResult(False)

@@ -22,11 +22,11 @@ Public Class Q1_14
                 formula = CStr(ws.Range("D5").Formula).Replace(" ", "")
 
                 ' RANDARRAY(5,3,2,5,...) fills 5 rows by 3 columns with values between 2 and
-                ' 5. The fifth argument may be TRUE or any numeric literal, with or without a
-                ' leading minus.
+                ' 5. The fifth argument may be TRUE or any nonzero numeric literal, with or
+                ' without a leading minus.
                 strReasult.AddResult(clsExcelQuest.CompFormula(formula, "=RANDARRAY(5,3,2,5,TRUE)") _
-                                         OrElse clsExcelQuest.CompFormula2(formula, "=RANDARRAY\(5,3,2,5,[0-9\.]*\)$") _
-                                         OrElse clsExcelQuest.CompFormula2(formula, "=RANDARRAY\(5,3,2,5,-[0-9\.]*\)$")
+                                         OrElse clsExcelQuest.CompFormula2(formula, "=RANDARRAY\(5,3,2,5,[0-9\.]*[1-9][0-9\.]*\)$") _
+                                         OrElse clsExcelQuest.CompFormula2(formula, "=RANDARRAY\(5,3,2,5,-[0-9\.]*[1-9][0-9\.]*\)$")
                 )
                 ' A literal 0 would pass the numeric pattern above, but 0 asks for decimals
                 ' rather than whole numbers, so it is rejected separately.

@@ -55,7 +55,7 @@ Public Class Q1_24
           For i As Integer = 1 To wksheet.Shapes.Count
             '図形の種類の一つがグラフの場合
             If wksheet.Shapes.Item(i).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
-              Dim chartDoc As Microsoft.Office.Interop.Excel.Chart = CType(wksheet.ChartObjects(i), Microsoft.Office.Interop.Excel.ChartObject).Chart
+              Dim chartDoc As Microsoft.Office.Interop.Excel.Chart = CType(wksheet.Shapes.Item(i).OLEFormat.Object, Microsoft.Office.Interop.Excel.ChartObject).Chart
               Dim serisCollection As Microsoft.Office.Interop.Excel.SeriesCollection = CType(chartDoc.SeriesCollection, Microsoft.Office.Interop.Excel.SeriesCollection)
               'グラフに使うブックのパス
               If IO.Directory.Exists(strExplzippath) Then

@@ -76,7 +76,7 @@ Public Class Q2_02
 				msg = System.IO.Path.Combine(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName), "__" + targetWorkbook.Name)
 
 				'sheetProtectionタグにsaltValueがある場合はパスワードが設定されている
-				xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(msg, "xl\worksheets\sheet2.xml")))
+				xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(msg, "xl\worksheets\sheet" & sheetNum & ".xml")))
 
 				Dim worksheetnodes As XmlNodeList = xmlDoc.DocumentElement.GetElementsByTagName("sheetProtection")
 				If Not worksheetnodes Is Nothing Then

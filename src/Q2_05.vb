@@ -53,7 +53,7 @@ Public Class Q2_05
 				If targetWorksheet.Shapes.Count > 0 AndAlso ChartNum > 0 Then	'グラフがある
 					For i = 1 To targetWorksheet.Shapes.Count
 						If targetWorksheet.Shapes.Item(i).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
-							Dim targetChart As Chart = CType(targetWorksheet.ChartObjects(i), ChartObject).Chart
+							Dim targetChart As Chart = CType(targetWorksheet.Shapes.Item(i).OLEFormat.Object, ChartObject).Chart
 							Dim targetSeriesCollection As SeriesCollection = targetChart.SeriesCollection()
 							If Directory.Exists(msg) Then
 								' Every file from chartEx1 to chartExN is tried against the

@@ -24,7 +24,7 @@ Public Class Q3_25
                 oResult.AddResult("売上グラフ" = rangeW.Worksheet.Name())
                 oResult.AddResult("mogi3-project5.xlsx" = CType(rangeW.Worksheet.Parent, Excel.Workbook).Name OrElse
                                   "mogi3-25.xlsx" = CType(rangeW.Worksheet.Parent, Excel.Workbook).Name)
-                For x = 0 To sAddr.Length
+                For x = 0 To sAddr.Length - 1
                     If rangeW.Address() = sAddr(x) Then
                         ' Clearing a matched address stops a second watch on the same cell from
                         ' counting twice. ix reaches 2 only when both cells are watched.

@@ -40,8 +40,7 @@ Public Class Q4_17 : Inherits Q4Base
                 If _Sheet403.Shapes.Count > 0 AndAlso _chartnum > 0 Then
                     For a2 = 1 To _Sheet403.Shapes.Count
                         If _Sheet403.Shapes.Item(a2).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
-                            ' The shape index a2 is also used as the ChartObjects index.
-                            Dim _sheetd As Microsoft.Office.Interop.Excel.ChartObject = _Sheet403.ChartObjects(a2)
+                            Dim _sheetd As Microsoft.Office.Interop.Excel.ChartObject = _Sheet403.Shapes.Item(a2).OLEFormat.Object
                             Dim _Chart As Microsoft.Office.Interop.Excel.Chart = _sheetd.Chart
                             If Directory.Exists(_path) Then
 

@@ -27,6 +27,7 @@ Public Class Q5_07
                             '** グラフあり
 
                             chartNo += 1
+                            catResult = False
                             Dim chartObj As Excel.ChartObject = sheet.ChartObjects(chartNo)
                             chart = chartObj.Chart
                             Dim sc As Excel.SeriesCollection = chart.SeriesCollection

@@ -680,8 +680,11 @@ Public MustInherit Class clsExcelQuest
             ' Alerts are suppressed only for the save, so that no prompt blocks it, and the user's
             ' setting is put back right after.
             app.DisplayAlerts = False
-            app.ActiveWorkbook.Save()
-            app.DisplayAlerts = DisplayAlerts
+            Try
+                app.ActiveWorkbook.Save()
+            Finally
+                app.DisplayAlerts = DisplayAlerts
+            End Try
             Dim folderName As String = Path.Combine(clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
             Dim studyFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), folderName)
             Dim presentationFolder As String = Path.Combine(studyFolder, "__" + app.ActiveWorkbook.Name)

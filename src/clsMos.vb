@@ -134,17 +134,19 @@ Public Class clsMos
        Public Shared Function getCmdbarDispStatus(cmdName As String) As Boolean
            Dim icmdV As Boolean = False
 
+           Dim excelApp As Microsoft.Office.Interop.Excel.Application = Nothing
            Try
-               Dim excelApp As Microsoft.Office.Interop.Excel.Application
                ' Starts a separate Excel 16 instance only to read the bar, then quits it. A new
                ' automation instance is not visible by default.
                excelApp = CreateObject("Excel.Application.16")
                icmdV = excelApp.Application.CommandBars(cmdName).Visible
-
-               excelApp.Quit()
-               System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelApp)
            Catch ex As Exception
                ' Do nothing
+           Finally
+               If excelApp IsNot Nothing Then
+                   excelApp.Quit()
+                   System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelApp)
+               End If
            End Try
 
            Return icmdV
@@ -153,15 +155,17 @@ Public Class clsMos
        ' コマンドバーの表示状態を設定する関数
        Public Shared Sub setCmdbarDispStatus(cmdName As String, blnVisible As Boolean)
 
+           Dim excelApp As Microsoft.Office.Interop.Excel.Application = Nothing
            Try
-               Dim excelApp As Microsoft.Office.Interop.Excel.Application
                excelApp = CreateObject("Excel.Application.16")
                excelApp.Application.CommandBars(cmdName).Visible = blnVisible
-
-               excelApp.Quit()
-               System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelApp)
            Catch ex As Exception
                ' Do nothing
+           Finally
+               If excelApp IsNot Nothing Then
+                   excelApp.Quit()
+                   System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelApp)
+               End If
            End Try
        End Sub
 
