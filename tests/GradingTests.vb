@@ -40,6 +40,11 @@ Public Class GradingTests
         Return app.ActiveWorkbook.Sheets(name)
     End Function
 
+    ' A shape that holds no chart, such as a user may leave beside a chart.
+    Friend Shared Sub AddTextbox(ws As Excel.Worksheet)
+        ws.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, 0, 0, 100, 20)
+    End Sub
+
     ''' <summary>
     ''' A copy of the exam workbook with parts as Excel's Save writes them; each part's
     ''' new text is made from its old one ("" when missing).
@@ -128,7 +133,7 @@ Public Class GradingTests
     <Fact>
     Public Sub ChartTasksBehindATextBox()
         Dim newChart = Function(ws As Excel.Worksheet) As Excel.Chart
-                           ws.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, 0, 0, 100, 20)
+                           AddTextbox(ws)
                            Return DirectCast(ws.ChartObjects(), Excel.ChartObjects).Add().Chart
                        End Function
         Dim stacked = Sub(app As Excel.Application, title As Boolean)

@@ -14,11 +14,6 @@ Public Class PivotTests
         Return DirectCast(ws.PivotTables(), Excel.PivotTables).Add(source, destination)
     End Function
 
-    ' A shape that holds no chart, such as a user may leave beside a chart.
-    Private Shared Sub AddTextbox(ws As Excel.Worksheet)
-        ws.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, 0, 0, 100, 20)
-    End Sub
-
     Private Shared Function Sum(col As String) As Func(Of IEnumerable(Of Rec), Object)
         Return Function(rs) rs.Sum(Function(x) CDbl(x(col)))
     End Function
