@@ -69,8 +69,7 @@ Public Class clsBackup
             For i As Short = 1 To clsMosBase.ExamQty
 
                 'テキストファイルの設問を読込んでXMLをつくる
-                Dim _questTextXml As XmlDocument = clsXml.LoadXml(clsMosBase.GetExamTextFilePath(i), False)
-                listQuestTextXml.Add(clsXml.GetRootNode(_questTextXml))
+                listQuestTextXml.Add(clsXml.GetRootNode(clsXml.LoadXml(clsMosBase.GetExamTextFilePath(i), False)))
             Next
 
             'ルートノードの取得
@@ -271,8 +270,7 @@ Public Class clsBackup
             rootNode.RemoveAll()
 
             '試験情報の追加
-            Dim eRes As XmlElement = exam.GetResultXml(xmlDoc, True)
-            rootNode.AppendChild(eRes)
+            rootNode.AppendChild(exam.GetResultXml(xmlDoc, True))
 
             Dim eQuestCon As XmlElement = xmlDoc.CreateElement("questContainer")
             ' The enum is stored as its integer and read back with CInt, so renumbering

@@ -206,7 +206,7 @@ Public MustInherit Class clsExcelQuest
     ''' </summary>
     Protected ReadOnly Property _Excel As clsExcelWindow
         Get
-            Return CType(MyBase._App, clsExcelWindow)
+            Return MyBase._App
         End Get
 
     End Property
@@ -435,7 +435,7 @@ Public MustInherit Class clsExcelQuest
                     If IsDBNull(object1) Or IsDBNull(object2) Then
                         rst.AddResult(False)
                     Else
-                        rst.AddResult(CType(object1, [Boolean]) = CType(object2, [Boolean]))
+                        rst.AddResult(CType(object1, Boolean) = CType(object2, Boolean))
                     End If
                 End If
             End If
@@ -624,21 +624,21 @@ Public MustInherit Class clsExcelQuest
                             If object1TypeFlag Xor object2TypeFlag Then
                                 rst.AddResult(False)
                             Else
-                                rst.AddResult(CBool(object1.AlertStyle = object2.AlertStyle))
-                                rst.AddResult(CBool(object1.ErrorMessage = object2.ErrorMessage))
-                                rst.AddResult(CBool(object1.ErrorTitle = object2.ErrorTitle))
-                                rst.AddResult(CBool(object1.Formula1 = object2.Formula1))
-                                rst.AddResult(CBool(object1.Formula2 = object2.Formula2))
-                                rst.AddResult(CBool(object1.IgnoreBlank = object2.IgnoreBlank))
-                                rst.AddResult(CBool(object1.IMEMode = object2.IMEMode))
-                                rst.AddResult(CBool(object1.InCellDropdown = object2.InCellDropdown))
-                                rst.AddResult(CBool(object1.InputMessage = object2.InputMessage))
-                                rst.AddResult(CBool(object1.InputTitle = object2.InputTitle))
-                                rst.AddResult(CBool(object1.Operator = object2.Operator))
-                                rst.AddResult(CBool(object1.ShowError = object2.ShowError))
-                                rst.AddResult(CBool(object1.ShowInput = object2.ShowInput))
-                                rst.AddResult(CBool(object1.Type = object2.Type))
-                                rst.AddResult(CBool(object1.Value = object2.Value))
+                                rst.AddResult(object1.AlertStyle = object2.AlertStyle)
+                                rst.AddResult(object1.ErrorMessage = object2.ErrorMessage)
+                                rst.AddResult(object1.ErrorTitle = object2.ErrorTitle)
+                                rst.AddResult(object1.Formula1 = object2.Formula1)
+                                rst.AddResult(object1.Formula2 = object2.Formula2)
+                                rst.AddResult(object1.IgnoreBlank = object2.IgnoreBlank)
+                                rst.AddResult(object1.IMEMode = object2.IMEMode)
+                                rst.AddResult(object1.InCellDropdown = object2.InCellDropdown)
+                                rst.AddResult(object1.InputMessage = object2.InputMessage)
+                                rst.AddResult(object1.InputTitle = object2.InputTitle)
+                                rst.AddResult(object1.Operator = object2.Operator)
+                                rst.AddResult(object1.ShowError = object2.ShowError)
+                                rst.AddResult(object1.ShowInput = object2.ShowInput)
+                                rst.AddResult(object1.Type = object2.Type)
+                                rst.AddResult(object1.Value = object2.Value)
                             End If
                         End If
                     End If
@@ -658,12 +658,12 @@ Public MustInherit Class clsExcelQuest
         ' Only the answer is cut, at its first colon. Whatever precedes that colon is dropped, and
         ' the expected text is compared whole after trimming. For example, "Name: total" against
         ' "total" compares "total" with "total".
-        Dim bias As Integer = object1.IndexOf(":")
+        Dim colonPos As Integer = object1.IndexOf(":")
 
-        If bias < 0 Then
+        If colonPos < 0 Then
             Return clsOfficeQuest.CompStr(object1.Trim(), object2.Trim())
         Else
-            Return clsOfficeQuest.CompStr(object1.Substring(bias + 1).Trim(), object2.Trim())
+            Return clsOfficeQuest.CompStr(object1.Substring(colonPos + 1).Trim(), object2.Trim())
         End If
 
 
@@ -687,18 +687,18 @@ Public MustInherit Class clsExcelQuest
             End Try
             Dim folderName As String = Path.Combine(clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
             Dim studyFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), folderName)
-            Dim presentationFolder As String = Path.Combine(studyFolder, "__" + app.ActiveWorkbook.Name)
-            Dim workfilePath As String = Path.Combine(presentationFolder, "temp.zip")
-            My.Computer.FileSystem.CreateDirectory(presentationFolder)
+            Dim xmlFolder As String = Path.Combine(studyFolder, "__" + app.ActiveWorkbook.Name)
+            Dim workfilePath As String = Path.Combine(xmlFolder, "temp.zip")
+            My.Computer.FileSystem.CreateDirectory(xmlFolder)
             My.Computer.FileSystem.CopyFile(Path.Combine(studyFolder, app.ActiveWorkbook.Name), workfilePath, True)
 
             ' Entry names are decoded as Shift_JIS, and existing files from an earlier extraction
             ' are overwritten.
             Using zip1 As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(workfilePath, New Ionic.Zip.ReadOptions With {.Encoding = System.Text.Encoding.GetEncoding("shift_jis")})
                 zip1.ExtractExistingFile = Ionic.Zip.ExtractExistingFileAction.OverwriteSilently
-                zip1.ExtractAll(presentationFolder)
+                zip1.ExtractAll(xmlFolder)
             End Using
-            rtnDir = presentationFolder
+            rtnDir = xmlFolder
 
         Catch ex As Exception
             rtnDir = ""
@@ -828,8 +828,7 @@ Public MustInherit Class clsExcelQuest
         Dim rtnValue As String = ""
         Try
             Dim xmlDoc As New System.Xml.XmlDocument()
-            Dim nt As System.Xml.XmlNameTable = xmlDoc.NameTable
-            Dim nsmgr As New System.Xml.XmlNamespaceManager(nt)
+            Dim nsmgr As New System.Xml.XmlNamespaceManager(xmlDoc.NameTable)
             clsXml.AddNamespace(nsmgr)
             nsmgr.AddNamespace("xl", "http://schemas.openxmlformats.org/spreadsheetml/2006/main")
 
@@ -848,7 +847,7 @@ Public MustInherit Class clsExcelQuest
                 ' The attribute is looked up by its qualified name, so this relies on the
                 ' relationship namespace prefix being "r" as written in the file.
                 Dim attr As System.Xml.XmlAttribute = selNode.Attributes("r:id")
-                Dim SelReletionShip As System.Xml.XmlNode = Nothing
+                Dim relationshipNode As System.Xml.XmlNode = Nothing
                 If IsNothing(attr) = False Then
 
                     xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(excelXmlPath, "xl\_rels\workbook.xml.rels")))
@@ -858,25 +857,25 @@ Public MustInherit Class clsExcelQuest
                                 For Each selNode3 As System.Xml.XmlNode In selNode2.ChildNodes
                                     If selNode3.Name = "Relationship" AndAlso
                                     selNode3.Attributes("Id").Value = attr.Value Then
-                                        SelReletionShip = selNode3
+                                        relationshipNode = selNode3
                                         Exit For
                                     End If
                                 Next
                             End If
-                            If IsNothing(SelReletionShip) = False Then
+                            If IsNothing(relationshipNode) = False Then
                                 Exit For
                             End If
                         Next
-                        If IsNothing(SelReletionShip) = False Then
+                        If IsNothing(relationshipNode) = False Then
                             Exit For
                         End If
                     Next
 
                 End If
-                If IsNothing(SelReletionShip) = False Then
+                If IsNothing(relationshipNode) = False Then
                     ' The Target is percent-encoded in the package, so it is decoded to match file
                     ' names on disk.
-                    rtnValue = System.Uri.UnescapeDataString(SelReletionShip.Attributes("Target").Value)
+                    rtnValue = System.Uri.UnescapeDataString(relationshipNode.Attributes("Target").Value)
                 End If
             End If
 
@@ -932,8 +931,7 @@ Public MustInherit Class clsExcelQuest
             For Each key As String In _TmpRegKeyList
                 Dim obj As Object = op.GetValue(key)
                 If IsNothing(obj) = False Then
-                    Dim val As Long = CType(obj, Long)
-                    Me._TmpRegValueList.Add(key, val)
+                    Me._TmpRegValueList.Add(key, CType(obj, Long))
                     If isClear = True Then
                         op.DeleteValue(key)
                     End If

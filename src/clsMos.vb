@@ -83,7 +83,7 @@ Public Class clsMos
 	''' <summary>
 	''' 解説フォームのラインカラー
 	''' </summary>
-	Public Shared ReadOnly InstructionFormLineColor As Color = Color.FromArgb((33), (115), (70))
+	Public Shared ReadOnly InstructionFormLineColor As Color = Color.FromArgb(33, 115, 70)
 
        ' office関連のリソース
        ' CreateProcessする場合Wordならwinword.exeを指定する
@@ -132,14 +132,14 @@ Public Class clsMos
 
        ' コマンドバーの表示状態を取得する関数
        Public Shared Function getCmdbarDispStatus(cmdName As String) As Boolean
-           Dim icmdV As Boolean = False
+           Dim isVisible As Boolean = False
 
            Dim excelApp As Microsoft.Office.Interop.Excel.Application = Nothing
            Try
                ' Starts a separate Excel 16 instance only to read the bar, then quits it. A new
                ' automation instance is not visible by default.
                excelApp = CreateObject("Excel.Application.16")
-               icmdV = excelApp.Application.CommandBars(cmdName).Visible
+               isVisible = excelApp.Application.CommandBars(cmdName).Visible
            Catch ex As Exception
                ' Do nothing
            Finally
@@ -149,7 +149,7 @@ Public Class clsMos
                End If
            End Try
 
-           Return icmdV
+           Return isVisible
        End Function
 
        ' コマンドバーの表示状態を設定する関数

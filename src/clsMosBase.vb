@@ -42,8 +42,7 @@ Public MustInherit Class clsMosBase
         Dim asm As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly
         ' The name must match the embedded resource exactly; otherwise the stream is Nothing and
         ' constructing the Icon fails.
-        Dim mainIcon As Drawing.Icon = New Drawing.Icon(asm.GetManifestResourceStream(MOS365.clsMos._IconName))
-        Return mainIcon
+        Return New Drawing.Icon(asm.GetManifestResourceStream(MOS365.clsMos._IconName))
     End Function
 
     ''' <summary>
@@ -137,7 +136,6 @@ Public MustInherit Class clsMosBase
         Dim fileName As String
         ' 初期処理
         Dim _examNo As Int16 = velrovikStartMenu.Exam
-        Dim category As String = String.Format("{0}-{0:D2}", examNo, categoryNo)
         Dim extName As String = Path.GetExtension(sourceFileName)
         ' ＜処理①＞ カテゴリ別Examファイル名設定
         fileName = String.Format("mogi{0}-{1:D2}{2}", examNo, categoryNo, extName)
@@ -151,7 +149,6 @@ Public MustInherit Class clsMosBase
         Dim fileName As String
         ' 初期処理
         Dim _examNo As Int16 = velrovikStartMenu.Exam
-        Dim category As String = String.Format("{0}-{0:D2}", examNo, categoryNo)
         Dim extName As String = Path.GetExtension(sourceFileName)
         ' ＜処理①＞ カテゴリ別Examファイル名設定
         fileName = String.Format("mogi{0}-project{1}{2}", examNo, categoryNo, extName)
@@ -214,10 +211,10 @@ Public MustInherit Class clsMosBase
     ''' <param name="ExamNo"></param>
     ''' <returns></returns>
     Public Shared Function GetExamTextFilePath(ExamNo As Short) As String
-        Dim categoryXmlPath As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data")
-        categoryXmlPath = System.IO.Path.Combine(categoryXmlPath, ExamNo)
-        categoryXmlPath = System.IO.Path.Combine(categoryXmlPath, "text.xml")
-        Return categoryXmlPath
+        Dim textXmlPath As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data")
+        textXmlPath = System.IO.Path.Combine(textXmlPath, ExamNo)
+        textXmlPath = System.IO.Path.Combine(textXmlPath, "text.xml")
+        Return textXmlPath
     End Function
     ''' <summary>
     ''' イメージファイルのパスから
@@ -225,10 +222,10 @@ Public MustInherit Class clsMosBase
     ''' <param name="ExamNo"></param>
     ''' <returns></returns>
     Public Shared Function GetExamImageFilePath(ExamNo As Short, fileName As String) As String
-        Dim categoryXmlPath As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data")
-        categoryXmlPath = System.IO.Path.Combine(categoryXmlPath, ExamNo)
-        categoryXmlPath = System.IO.Path.Combine(categoryXmlPath, fileName)
-        Return categoryXmlPath
+        Dim imagePath As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data")
+        imagePath = System.IO.Path.Combine(imagePath, ExamNo)
+        imagePath = System.IO.Path.Combine(imagePath, fileName)
+        Return imagePath
     End Function
     ''' <summary>
     ''' Exam:mogiフォルダ下の（fileNameで指定されたファイル名/または最上位フォルダ）へのフルパス
