@@ -29,7 +29,7 @@ Public Class velrovikPrintResult
         Me.pnlQuestListHeader2.BackColor = Color.FromArgb(37, 94, 188)
     End Sub
 
-    Private Sub velrovikResult_Load(sender As Object, e As EventArgs) _
+    Private Sub velrovikPrintResult_Load(sender As Object, e As EventArgs) _
         Handles Me.Load
         ' This is the default instance of velrovikStartMenu. Every section below reads its Exam, so
         ' this must be set before the _Make calls.
@@ -116,23 +116,21 @@ Public Class velrovikPrintResult
 
     Private Sub _MakeQuest()
         Dim objExamQuestCategoryList As New clsExamQuestCategoryList
-        If _StartMenu.Exam.ExamNo <> 99 Then
+        If _StartMenu.Exam.ExamNo <> clsMosBase.ExamRandomNo Then
             objExamQuestCategoryList.SetCategoryList(_StartMenu.Exam.ExamNo)
         End If
         Dim objListucResultQuest As New List(Of ucPrintResultQuest)
-        Dim displayQuestNo = 0
+        Dim projectDisplayNo = 0
         Dim taskCategory As New List(Of Integer)
         Dim NoLastOnLeft As Integer = 1
         Dim projectAllCase As Integer
         Dim totalTaskInLeft As Integer = 25
-        Dim flagCheckExact As Integer = 0
         Dim taskIndexToPrint As Integer
-        Dim restTaskCount As Boolean = False
+        Dim isSplitAt15 As Boolean = False
         Dim totalProjectPerDoneInLeft As Integer = 3
-        Dim leftEndLocation(1) As Integer
+        Dim columnNextTop(1) As Integer
         Dim parPnlQuestList() As Panel = {pnlQuestList, pnlQuestList2}
-        Dim UpDownIndex As Integer = 0
-        Dim proOrderLoop As Integer = 1
+        Dim columnIndex As Integer = 0
         Dim totalProCount As Integer = 0
         ' Index 24 is read directly, so QuestList needs at least 25 entries. projectAllCase is the
         ' project value of the 25th question.
@@ -174,7 +172,7 @@ Public Class velrovikPrintResult
                 End If
             End If
 
-            ' Either sum-of-15 branch sets restTaskCount, so once one matches, the sum-of-16
+            ' Either sum-of-15 branch sets isSplitAt15, so once one matches, the sum-of-16
             ' branches are skipped for the rest of the list.
             If (projectCond + (cntByQuestList + 1)) = 15 _
                 AndAlso _StartMenu.Exam.QuestList(cntByQuestList).ProjectNo <> _StartMenu.Exam.QuestList(cntByQuestList + 1).ProjectNo Then
@@ -185,7 +183,7 @@ Public Class velrovikPrintResult
                 ' In every branch this reduces to 25 - leftTaskCount, since projectAllCase and
                 ' proCase cancel out. For example, leftTaskCount 12 gives rightTaskCount 13.
                 rightTaskCount = (projectAllCase + totalTaskInLeft) - (proCase + leftTaskCount) - taskIndexToPrint
-                restTaskCount = True
+                isSplitAt15 = True
 
             ElseIf (projectCond + (cntByQuestList + 1)) = 15 _
                     AndAlso _StartMenu.Exam.QuestList(cntByQuestList).ProjectNo = _StartMenu.Exam.QuestList(cntByQuestList + 1).ProjectNo Then
@@ -194,10 +192,10 @@ Public Class velrovikPrintResult
                 leftLastRowExists = True
                 taskIndexToPrint = projectAllCase - proCase
                 rightTaskCount = (projectAllCase + totalTaskInLeft) - (proCase + leftTaskCount) - taskIndexToPrint
-                restTaskCount = True
+                isSplitAt15 = True
 
             ElseIf (projectCond + (cntByQuestList + 1)) = 16 _
-                    AndAlso Not restTaskCount _
+                    AndAlso Not isSplitAt15 _
                     AndAlso _StartMenu.Exam.QuestList(cntByQuestList).ProjectNo <> _StartMenu.Exam.QuestList(cntByQuestList + 1).ProjectNo Then
                 proCase = NoLastOnLeft - 1
                 leftTaskCount = 16 - proCase
@@ -206,7 +204,7 @@ Public Class velrovikPrintResult
                 rightTaskCount = (projectAllCase + totalTaskInLeft) - (proCase + leftTaskCount) - taskIndexToPrint
 
             ElseIf (projectCond + (cntByQuestList + 1)) = 16 _
-                    AndAlso Not restTaskCount _
+                    AndAlso Not isSplitAt15 _
                     AndAlso _StartMenu.Exam.QuestList(cntByQuestList).ProjectNo = _StartMenu.Exam.QuestList(cntByQuestList + 1).ProjectNo Then
                 proCase = NoLastOnLeft
                 leftTaskCount = 16 - proCase
@@ -225,11 +223,11 @@ Public Class velrovikPrintResult
             Dim objExamQuestCategory = objExamQuestCategoryList02.GetCategory(_StartMenu.Exam.QuestList(cntByQuestList).QuestNo, True)
 
             ' When a category is found, a header row goes in before the question row.
-            ' displayQuestNo counts headers only, and question rows keep their position number.
+            ' projectDisplayNo counts headers only, and question rows keep their position number.
             If Not IsNothing(objExamQuestCategory) Then
-                displayQuestNo += 1
+                projectDisplayNo += 1
                 Dim objucPrintResultQuest As New ucPrintResultQuest
-                objucPrintResultQuest.SetCategoryData(displayQuestNo, objExamQuestCategory.Title)
+                objucPrintResultQuest.SetCategoryData(projectDisplayNo, objExamQuestCategory.Title)
                 objListucResultQuest.Add(objucPrintResultQuest)
             End If
 
@@ -241,27 +239,25 @@ Public Class velrovikPrintResult
         Next
         ' Rows go to the left column until a fourth category header appears. That header and every
         ' row after it go to the right column, so the left column holds at most three projects.
-        For argProOrderLoop = 0 To (objListucResultQuest.Count - 1)
-            If objListucResultQuest(argProOrderLoop).IsCategory = True Then
+        For rowIndex = 0 To (objListucResultQuest.Count - 1)
+            If objListucResultQuest(rowIndex).IsCategory = True Then
                 totalProCount = totalProCount + 1
             End If
             If (totalProCount > totalProjectPerDoneInLeft) Then
-                UpDownIndex = 1
-                proOrderLoop = 1
+                columnIndex = 1
             End If
-            ' leftEndLocation keeps the next free top for each column, so rows stack without gaps
+            ' columnNextTop keeps the next free top for each column, so rows stack without gaps
             ' in the order they were built.
-            objListucResultQuest(argProOrderLoop).Location = New Point(0, leftEndLocation(UpDownIndex))
-            parPnlQuestList(UpDownIndex).Controls.Add(objListucResultQuest(argProOrderLoop))
-            leftEndLocation(UpDownIndex) += objListucResultQuest(argProOrderLoop).Height
-            proOrderLoop = proOrderLoop + 1
+            objListucResultQuest(rowIndex).Location = New Point(0, columnNextTop(columnIndex))
+            parPnlQuestList(columnIndex).Controls.Add(objListucResultQuest(rowIndex))
+            columnNextTop(columnIndex) += objListucResultQuest(rowIndex).Height
 
         Next
         ' The closing rule lines move from their designer positions to just below the last row of
         ' each column.
-        Label15.Location = New Point(0, leftEndLocation(0))
+        Label15.Location = New Point(0, columnNextTop(0))
         Label15.Visible = True
-        Label20.Location = New Point(0, leftEndLocation(1))
+        Label20.Location = New Point(0, columnNextTop(1))
         Label20.Visible = True
 
     End Sub

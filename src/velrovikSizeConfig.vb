@@ -12,9 +12,9 @@ Public Class velrovikSizeConfig
 
         ' AutoScaleMode is None, so sizes are scaled by DPI here; at 144 DPI the height becomes
         ' 120.
-        Me.Height = 80 * 1 * (GetDpi.X / 96)
-        Me.Width = Me.Width * 1 * (GetDpi.X / 96)
-        trbSize.Width = trbSize.Width * 1 * (GetDpi.X / 96)
+        Me.Height = 80 * (GetDpi.X / 96)
+        Me.Width = Me.Width * (GetDpi.X / 96)
+        trbSize.Width = trbSize.Width * (GetDpi.X / 96)
 
         ' Centres the three controls; at 96 DPI, (260 - (23 + 23 + 186)) / 2 = 14.
         Dim cx As Integer = (Me.ClientSize.Width - (btnMinus.Width + btnPlus.Width + trbSize.Width)) / 2
@@ -24,10 +24,7 @@ Public Class velrovikSizeConfig
 
 
         'タスクバーの上、画面左側に表示
-        Dim x = 30
-        Dim y = owner.Top + owner.Height - 30 - Me.Height
-
-        Me.Location = New Point(x, y)
+        Me.Location = New Point(30, owner.Top + owner.Height - 30 - Me.Height)
         velrovikExam.FontSet_Fixed(True)
     End Sub
 
@@ -63,8 +60,8 @@ Public Class velrovikSizeConfig
         setSize(trbSize.Value)
     End Sub
 
-    Private Sub setSize(lv As Integer)
-        ownerFm.setTextSize(lv)
+    Private Sub setSize(level As Integer)
+        ownerFm.setTextSize(level)
     End Sub
 
 End Class
