@@ -27,7 +27,7 @@ Public Class Q1_01
         Dim studyPath As String = Path.Combine(studyDocumentsPath, clsMos._StudyFolderName)
 
         Dim backupDirectory As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
-        Dim _velrovikFormFraction = My.Forms.velrovikExam
+        Dim examForm = My.Forms.velrovikExam
 
         ' AccessVBOM is forced to 1 on every setup.
         clsCommon.SetRegValue(clsMos.OfficeSecurityKey, "AccessVBOM", 1, RegistryValueKind.DWord)
@@ -38,7 +38,7 @@ Public Class Q1_01
         ' During the exam the saved setting lives in the history backup folder. That folder is
         ' created here because the writers in Mark and AfterProject do not create it. After the
         ' exam the setting is read from the study folder.
-        If _velrovikFormFraction.ExamEnd = False Then
+        If examForm.ExamEnd = False Then
             vbaWarningFilePath = Path.Combine(backupDirectory, vbaWarningFileName)
             Directory.CreateDirectory(backupDirectory)
         Else
@@ -67,21 +67,20 @@ Public Class Q1_01
         MyBase.AfterProject(isTask)
 
         Dim studyDocumentsPath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName)
-        Dim studyPath As String = Path.Combine(studyDocumentsPath, clsMos._StudyFolderName)
 
         Dim backupDirectory As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
         Dim vbaWarningFileName As String = "regiq1-1-1.txt"
         Dim userSettingFilePath As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "userSettings.xml")
         Dim vbaWarningRead As String = ""
 
-        Dim _velrovikFormFraction = My.Forms.velrovikExam
+        Dim examForm = My.Forms.velrovikExam
         'Excel終了
         _App.CloseOffice(False)
 
         Dim vbaWarning As Object = clsCommon.GetRegValue(clsMos.OfficeSecurityKey, "VBAWarnings")
         ' During the exam the current value is kept in the backup file for the next BeforeProject.
         ' The registry then goes back to the value in userSettings.xml, or 2 when none is stored.
-        If _velrovikFormFraction.ExamEnd = False Then
+        If examForm.ExamEnd = False Then
             If Not IsNothing(vbaWarning) Then
                 Dim vbawFileWriter As New StreamWriter(Path.Combine(backupDirectory, vbaWarningFileName), False, System.Text.Encoding.GetEncoding("shift_jis"))
                 vbawFileWriter.Write(CLng(vbaWarning))
@@ -116,9 +115,6 @@ Public Class Q1_01
     ''' </summary>
     Public Overrides Sub AfterClose()
         MyBase.AfterClose()
-
-        Dim studyDocumentsPath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName)
-        Dim studyPath As String = Path.Combine(studyDocumentsPath, clsMos._StudyFolderName)
 
         Dim backupDirectory As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
         Dim vbaWarningFileName As String = "regiq1-1-1.txt"
@@ -155,8 +151,6 @@ Public Class Q1_01
             result.AddResult(CInt(vbaWarningRegEdit) = 3)
             'BUG_EX365-197　ここまで
 
-            Dim docuPath As String = Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName)
-            Dim studyPath As String = Path.Combine(docuPath, clsMos._StudyFolderName)
             Dim backupDirectory = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
 
             '一時バックアップファイル書き込み

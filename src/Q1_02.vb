@@ -49,10 +49,10 @@ Public Class Q1_02
                 result.AddResult(clsExcelQuest.CompFormula(formatCondition.Formula1, "=$L4>=80000") _
                                  OrElse clsExcelQuest.CompFormula(formatCondition.Formula1, "=80000<=$L4"))
 
-                result.AddResult(CDbl(formatCondition.Interior.Color) = CDbl(5296274))
-                result.AddResult(CDbl(formatCondition.Interior.ColorIndex) = CDbl(43))
+                result.AddResult(CDbl(formatCondition.Interior.Color) = 5296274)
+                result.AddResult(CDbl(formatCondition.Interior.ColorIndex) = 43)
                 ' 2 is xlExpression, a formula-based rule.
-                result.AddResult(formatCondition.Type = 2)
+                result.AddResult(formatCondition.Type = Excel.XlFormatConditionType.xlExpression)
                 ' DBNull means the rule leaves the property unset, which counts as unchanged.
                 result.AddResult(IsDBNull(formatCondition.Font.Color) OrElse CInt(formatCondition.Font.Color) = 0)
                 result.AddResult(IsDBNull(formatCondition.Font.Italic) OrElse Not CBool(formatCondition.Font.Italic))

@@ -19,7 +19,6 @@ Public Class Q1_05
             logger.Info("QE01")
             Dim sheetNumber As Integer = findSheetNumber("売上実績")
             If (sheetNumber > 0) then
-                Dim wb As Microsoft.Office.Interop.Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim sheet As Microsoft.Office.Interop.Excel.Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNumber)
                 ' Exactly one scenario must exist. It is then fetched by the name 115%, and a
                 ' scenario under any other name throws and is recorded as a failure.

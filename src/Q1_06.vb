@@ -120,8 +120,7 @@ Public Class Q1_06
                 ' The first rule is read before the count is checked. With no rules this throws,
                 ' and the catch adds a False result.
                 Dim cond As Excel.FormatCondition = wsTarget.Range("B4:C53").FormatConditions(1)
-                Dim fcc = wsTarget.Range("B4:C53").FormatConditions.Count
-                result.AddResult(fcc = 1)
+                result.AddResult(wsTarget.Range("B4:C53").FormatConditions.Count = 1)
                 result.AddResult(cond.Type = Excel.XlFormatConditionType.xlExpression)
                 ' Both ways of writing the same comparison are accepted.
                 result.AddResult(clsExcelQuest.CompFormula(cond.Formula1, "=$E4<20000") OrElse

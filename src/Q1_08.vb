@@ -108,7 +108,6 @@ Public Class Q1_08
             Dim sheetNo As Integer = findSheetNumber("2024年度利用状況")
 
             If (sheetNo > 0) Then
-                Dim workbook As Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim wsTarget As Excel.Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNo)
                 For row As Integer = 4 To 207
                     result.AddResult(CStr(wsTarget.Range("J" & CStr(row)).Formula) = "=$J$1*I" & CStr(row))

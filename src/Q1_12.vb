@@ -21,9 +21,9 @@ Public Class Q1_12
                 ' once, before any setting is recorded.
                 If pv.DataBodyRange.Rows.Count <> 13 Then Return False
 
-                Dim pva2 As PivotField = pv.PivotFields("合計 / 金額")
+                Dim sumField As PivotField = pv.PivotFields("合計 / 金額")
                 ' The tested field must come before the sum field in the value area.
-                strReasult.AddResult(pvf.Position < pva2.Position)
+                strReasult.AddResult(pvf.Position < sumField.Position)
                 strReasult.AddResult(pvf.Caption = "受注件数")
                 strReasult.AddResult(pvf.Function = XlConsolidationFunction.xlCount)
                 strReasult.AddResult(pv.TableStyle2.Name = "PivotStyleLight17")

@@ -10,7 +10,6 @@ Public Class Q1_13
             logger.Info("QE01")
             Dim intSheetNo As Integer = findSheetNumber("ローンプラン")
             If intSheetNo > 0 Then
-                Dim wb As Workbook = _Excel.App.ActiveWorkbook
                 Dim ws As Worksheet = _Excel.App.ActiveWorkbook.Sheets(intSheetNo)
                 ' Columns C to F, crossed with rows 9 to 12 below, give the 16 formula cells
                 ' of the table.

@@ -34,7 +34,6 @@ Public Class Q1_15 : Inherits Q1Base
             If IO.Directory.Exists(folderPath) Then
                 'XMLファイルの内容を読み込む
                 xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(folderPath, "xl\workbook.xml")))
-                Dim xRoot = xmlDoc.DocumentElement
 
                 'ブックの保護解除()
                 Dim workbookProtection As System.Xml.XmlNode = xmlDoc.SelectSingleNode("//xl:workbook/xl:workbookProtection", nameSpaceManager)

@@ -20,19 +20,19 @@ Public Class Q1_17 : Inherits Q1Base
                 ' B11 showing 九州沖縄.
                 Dim startRow As Integer = 4
                 Dim endRow As Integer = 50
-                Dim kanto_s As Integer = 11
-                Dim kanto_e As Integer = 18
-                Dim kinki_s As Integer = 24
-                Dim kinki_e As Integer = 32
+                Dim kyushuStart As Integer = 11
+                Dim kyushuEnd As Integer = 18
+                Dim chugokuStart As Integer = 24
+                Dim chugokuEnd As Integer = 32
                 For index = startRow To endRow
-                    If index >= kanto_s AndAlso index <= kanto_e Then
+                    If index >= kyushuStart AndAlso index <= kyushuEnd Then
                         xResult.AddResult(objSheet.Rows(index).OutlineLevel = 2)
                         ' Text is the displayed string, so number formatting or a column too
                         ' narrow to show the value changes what is compared.
-                        xResult.AddResult(CBool(CStr(objSheet.Range("B" & index).Text) = "九州沖縄"))
-                    ElseIf index >= kinki_s AndAlso index <= kinki_e Then
+                        xResult.AddResult(CStr(objSheet.Range("B" & index).Text) = "九州沖縄")
+                    ElseIf index >= chugokuStart AndAlso index <= chugokuEnd Then
                         xResult.AddResult(objSheet.Rows(index).OutlineLevel = 2)
-                        xResult.AddResult(CBool(CStr(objSheet.Range("B" & index).Text) = "中国四国"))
+                        xResult.AddResult(CStr(objSheet.Range("B" & index).Text) = "中国四国")
                     Else
                         xResult.AddResult(objSheet.Rows(index).OutlineLevel = 1)
                     End If

@@ -26,7 +26,7 @@ Public Class Q1_18 : Inherits Q1Base
                     For objidx As Integer = 1 To objSheet.Shapes.Count
                         ' Reset for each shape, so all three conditions must hold on the same
                         ' chart.
-                        Dim note As Integer = 0
+                        Dim matchCount As Integer = 0
                         '図形がグラフなら
                         If objSheet.Shapes.Item(objidx).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
                             'チャート()
@@ -41,7 +41,7 @@ Public Class Q1_18 : Inherits Q1Base
                                         ' second must read name $B$5, categories $C$3:$F$3, values
                                         ' $C$5:$F$5 and plot order 2. Relative references, another
                                         ' sheet name or swapped plot order fail.
-                                        note += 1
+                                        matchCount += 1
                                     End If
                                 End If
 
@@ -53,7 +53,7 @@ Public Class Q1_18 : Inherits Q1Base
                                         ' The first series must be clustered columns and the
                                         ' second a plain line. Line-with-markers is a different
                                         ' chart type and fails.
-                                        note += 1
+                                        matchCount += 1
                                     End If
                                 End If
                                 '使用する軸()
@@ -62,14 +62,14 @@ Public Class Q1_18 : Inherits Q1Base
                                     '2つ目のシリーズの使用する軸
                                     If (CType(objChart.SeriesCollection(2), Microsoft.Office.Interop.Excel.Series).AxisGroup = Microsoft.Office.Interop.Excel.XlAxisGroup.xlSecondary) Then
                                         ' Only the second series may sit on the secondary axis.
-                                        note += 1
+                                        matchCount += 1
                                     End If
                                 End If
                             End If
                         End If
                         ' Exits at the first matching chart, so at most one True is added and
                         ' later shapes are ignored.
-                        If note = 3 Then
+                        If matchCount = 3 Then
                             xResult.AddResult(True)
                             Exit For
                         End If

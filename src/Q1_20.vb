@@ -47,7 +47,6 @@ Public Class Q1_20 : Inherits Q1Base
     ''' </summary>
     Public Overrides Sub AfterProject(isTask As Boolean)
         MyBase.AfterProject(isTask)
-        Dim studyFolderPath As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
         Dim backupFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
         Dim fileName As String = "regiq1-5-1.txt"
         Dim str As String = ""
@@ -61,9 +60,9 @@ Public Class Q1_20 : Inherits Q1Base
             If Not IsNothing(num) Then
                 ' Overwrites rather than appends, in Shift_JIS to match the reader. The backup
                 ' folder is created in BeforeProject under the same condition.
-                Dim objReader As New System.IO.StreamWriter(System.IO.Path.Combine(backupFolder, fileName), False, System.Text.Encoding.GetEncoding("shift_jis"))
-                Call objReader.Write(num)
-                Call objReader.Close()
+                Dim writer As New System.IO.StreamWriter(System.IO.Path.Combine(backupFolder, fileName), False, System.Text.Encoding.GetEncoding("shift_jis"))
+                Call writer.Write(num)
+                Call writer.Close()
             End If
 
             'ユーザー設定値()
@@ -100,7 +99,6 @@ Public Class Q1_20 : Inherits Q1Base
         'またExcelClosedメソッド内で実行しているのでこれが最後とは限らないし
 
         '後始末
-        Dim studyFolderPath As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
         Dim backupFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
         Dim fileName As String = "regiq1-5-1.txt"
         If System.IO.File.Exists(System.IO.Path.Combine(backupFolder, fileName)) Then
@@ -128,8 +126,6 @@ Public Class Q1_20 : Inherits Q1Base
             ' Grading also snapshots the interval, so the backup file reflects the value that was
             ' graded.
             If Not exam.ExamEnd Then
-
-                Dim studyFolderPath As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
                 Dim backupFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
 
                 'フォルダがなかったら作成
@@ -142,9 +138,9 @@ Public Class Q1_20 : Inherits Q1Base
                 If Not exam.ExamEnd Then
                     If Not IsNothing(num) Then
                         Dim fileName As String = "regiq1-5-1.txt"
-                        Dim objReader As New System.IO.StreamWriter(System.IO.Path.Combine(backupFolder, fileName), False, System.Text.Encoding.GetEncoding("shift_jis"))
-                        Call objReader.Write(num)
-                        Call objReader.Close()
+                        Dim writer As New System.IO.StreamWriter(System.IO.Path.Combine(backupFolder, fileName), False, System.Text.Encoding.GetEncoding("shift_jis"))
+                        Call writer.Write(num)
+                        Call writer.Close()
                     End If
                 End If
 

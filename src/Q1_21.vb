@@ -66,14 +66,14 @@ Public Class Q1_21
         result.AddResult(clsExcelQuest.CompFormula(CStr(sheet.Range("H507").Formula), "=SUBTOTAL(9,H4:H505)"))
         ' The letters are columns and the numbers are the subtotal and grand total rows. Every
         ' one of these cells must be blank.
-        Dim rowSet As String() = {"B", "C", "D", "E", "G"}
-        Dim colSet As Integer() = {86, 185, 252, 328, 403, 506, 507}
+        Dim columnLetters As String() = {"B", "C", "D", "E", "G"}
+        Dim totalRows As Integer() = {86, 185, 252, 328, 403, 506, 507}
         Dim isEmpty As Boolean = False
         ' Any non-blank cell sets isEmpty to False and leaves both loops, so True survives only
         ' when all 35 cells (5 x 7) are empty.
-        For Each row In rowSet
-          For Each col In colSet
-            If CStr(sheet.Range(row & CStr(col)).Text) = "" Then
+        For Each columnLetter In columnLetters
+          For Each totalRow In totalRows
+            If CStr(sheet.Range(columnLetter & CStr(totalRow)).Text) = "" Then
               isEmpty = True
             Else
               isEmpty = False

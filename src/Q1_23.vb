@@ -39,7 +39,7 @@ Public Class Q1_23
               result.AddResult(macroList.Count > 0)
 
               '期待値に正しいマクロが入っているか検証
-              Dim gtName As String() = {
+              Dim expectedLines As String() = {
                 "Sub グラフ作成()",
                 "'",
                 "' グラフ作成 Macro",
@@ -59,9 +59,9 @@ Public Class Q1_23
               ' Lines are compared one by one with exact, case- and space-sensitive equality, so
               ' indentation and comment lines must match the recorder's output. Lines after the
               ' 14th are not compared.
-              For index = 0 To gtName.Length - 1
+              For index = 0 To expectedLines.Length - 1
                 codeWk = macroList(index)
-                result.AddResult(codeWk.Equals(gtName(index)))
+                result.AddResult(codeWk.Equals(expectedLines(index)))
               Next
             End If
           End If

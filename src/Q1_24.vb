@@ -21,8 +21,8 @@ Public Class Q1_24
         Dim wksheet As Microsoft.Office.Interop.Excel._Worksheet = _
           _Excel.App.ActiveWorkbook.Sheets(sheetIndex)
 
-        Dim checkInkwork As Integer = 0
-        Dim reitChart As Boolean = False
+        Dim score As Integer = 0
+        Dim chartPassed As Boolean = False
         Dim workbookXml As XmlDocument = New XmlDocument
         Dim chartXml As XmlDocument = New XmlDocument
         'XmlDocument, XmlNameTable, XmlNamespaceManagerを作成する。
@@ -39,7 +39,7 @@ Public Class Q1_24
         'チャートのパス
         Dim charts As String() = IO.Directory.GetFiles(System.IO.Path.Combine(strExplzippath, "xl\charts"), "*", System.IO.SearchOption.TopDirectoryOnly)
         'チャートの個数
-        Dim chartvoid As Integer = 0
+        Dim chartExCount As Integer = 0
         'チャートは存在するか
         For Each chartPath In charts
           'ファイル名を抜く
@@ -47,11 +47,11 @@ Public Class Q1_24
           ' Funnel and other newer chart types are saved as chartEx parts, so only those are
           ' counted.
           If xmlPath.StartsWith("chartEx") Then
-            chartvoid = 1 + chartvoid
+            chartExCount = 1 + chartExCount
           End If
         Next chartPath
         'チャートあり
-        If wksheet.Shapes.Count > 0 AndAlso chartvoid > 0 Then
+        If wksheet.Shapes.Count > 0 AndAlso chartExCount > 0 Then
           For i As Integer = 1 To wksheet.Shapes.Count
             '図形の種類の一つがグラフの場合
             If wksheet.Shapes.Item(i).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
@@ -61,7 +61,7 @@ Public Class Q1_24
               If IO.Directory.Exists(strExplzippath) Then
                 ' Parts are opened as chartEx1 to chartExN, so their numbers must run from 1
                 ' without gaps.
-                For a As Integer = 1 To chartvoid
+                For a As Integer = 1 To chartExCount
                   'グラフにじょうごグラフを使用しているか
                   If chartDoc.ChartType <> Microsoft.Office.Interop.Excel.XlChartType.xlFunnel Then
                     Exit For
@@ -69,7 +69,7 @@ Public Class Q1_24
                   ' Scoring gives 1 for a funnel, 1 each for the category and value defined
                   ' names, 1 for layout and style, and 1 per series with data labels. A pass
                   ' needs exactly 5, i.e. 1+2+1+1.
-                  checkInkwork += 1
+                  score += 1
                   'ブックファイルを読み込む
                   workbookXml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(strExplzippath, "xl\workbook.xml")))
                   'グラフファイルを読み込む
@@ -89,39 +89,39 @@ Public Class Q1_24
                   'カテゴリ軸とセリーズ名
                   For j As Integer = 0 To itemList.Item(0).ChildNodes.Count - 1
                     If itemList.Item(0).ChildNodes.Item(j).Attributes("name").Value.Contains(savseries) AndAlso itemList.Item(0).ChildNodes.Item(j).InnerText = "イベント!$B$4:$B$7" Then
-                      checkInkwork += 1
+                      score += 1
                     ElseIf itemList.Item(0).ChildNodes.Item(j).Attributes("name").Value.Contains(value) AndAlso itemList.Item(0).ChildNodes.Item(j).InnerText = "イベント!$C$4:$C$7" Then
-                      checkInkwork += 1
+                      score += 1
                     End If
                   Next j
                   ' A score of 3 means a funnel plus both ranges. An extra matching name pushes
                   ' the score past 3 and skips the remaining checks.
-                  If checkInkwork = 3 Then
+                  If score = 3 Then
                     '凡例 項目名をセルから取得をするかチェック
                     If chartDoc.HasLegend = False AndAlso CType(chartDoc.HasAxis(Microsoft.Office.Interop.Excel.XlAxisType.xlCategory, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary), Boolean) AndAlso CType(chartDoc.ChartStyle, Integer) = 425 AndAlso chartDoc.ChartType = Microsoft.Office.Interop.Excel.XlChartType.xlFunnel Then
-                      checkInkwork += 1
+                      score += 1
                       For Each data As Microsoft.Office.Interop.Excel.Series In serisCollection
                         'データラベル
                         Dim datalabels As Microsoft.Office.Interop.Excel.DataLabels = CType(data.DataLabels(),
                                                                                         Microsoft.Office.Interop.Excel.DataLabels)
                         'データラベルの表示
-                        If data.HasDataLabels = True Then checkInkwork += 1
+                        If data.HasDataLabels = True Then score += 1
                       Next data
                     End If
                   End If
                   ' A second series with labels gives 6, which also fails. On a miss the score
                   ' restarts at 0 for the next part.
-                  If checkInkwork = 5 Then
+                  If score = 5 Then
                     result.AddResult(True)
-                    reitChart = True
+                    chartPassed = True
                     Exit For
                   Else
                     '初期化
-                    checkInkwork = 0
+                    score = 0
                   End If
                 Next
                 ' Once one chart passes, the remaining shapes are not examined.
-                If reitChart = True Then
+                If chartPassed = True Then
                   Exit For
                 End If
               Else

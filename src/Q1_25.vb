@@ -27,15 +27,15 @@ Public Class Q1_25
 
       ' Exactly one watch is allowed.
       result.AddResult(wkWatches.Count = 1)
-      Dim actual = New String() {"$D$7"}
+      Dim expected = New String() {"$D$7"}
       Dim wkRange As Microsoft.Office.Interop.Excel.Range = wkWatches(1).Source
       ' The watched cell must lie in a workbook with one of these two names.
       result.AddResult(CType(wkRange.Worksheet.Parent, Microsoft.Office.Interop.Excel.Workbook).Name = "mogi1-project5.xlsm" OrElse CType(wkRange.Worksheet.Parent, Microsoft.Office.Interop.Excel.Workbook).Name = "mogi1-25.xlsm")
-      For Count As Integer = 0 To actual.Length - 1
+      For index As Integer = 0 To expected.Length - 1
         ' Address() with no arguments returns an absolute address such as "$D$7". A matched
         ' entry is cleared so it cannot be counted twice.
-        If wkRange.Address() = actual(Count) Then
-          Array.Clear(actual, Count, 1)
+        If wkRange.Address() = expected(index) Then
+          Array.Clear(expected, index, 1)
           watchCount = watchCount + 1
           Exit For
         End If
