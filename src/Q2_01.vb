@@ -15,7 +15,7 @@ Public Class Q2_01
 	''' </summary>
 	Protected Overrides Function Mark() As Boolean
 		Dim ret As New clsResult
-		Dim msg As String = ""
+		Dim xmlFolder As String = ""
 
 		Try
 			logger.Info("QE01")
@@ -31,13 +31,13 @@ Public Class Q2_01
 				xMgr.AddNamespace("xl", "http://schemas.openxmlformats.org/spreadsheetml/2006/main")
 
 				'フォルダ
-				msg = System.IO.Path.Combine(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName), "__" + targetWorkbook.Name)
+				xmlFolder = System.IO.Path.Combine(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName), "__" + targetWorkbook.Name)
 
-				If System.IO.Directory.Exists(msg) Then				'Hiddenフォルダの存在チェック
+				If System.IO.Directory.Exists(xmlFolder) Then				'Hiddenフォルダの存在チェック
 
 					' The part is chosen by the sheet's position, so sheetN.xml must follow
 					' the workbook's sheet order.
-					xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(msg, "xl\worksheets\sheet" & sheetNum & ".xml")))		'注文書シートのsheetN.xmlを取得
+					xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(xmlFolder, "xl\worksheets\sheet" & sheetNum & ".xml")))		'注文書シートのsheetN.xmlを取得
 
 					Dim dataValidation As XmlNodeList = xmlDoc.DocumentElement.GetElementsByTagName("dataValidation")	'dataValidationの数を取得
 					If dataValidation.Count = 1 Then
@@ -47,15 +47,14 @@ Public Class Q2_01
 						' Ranges are split into their end cells, so "G14:G18" gives G14 and
 						' G18. Each item must be in column G, rows 14 to 18.
 						Dim Item() As String = dataValidation(0).Attributes("sqref").Value.Replace(":", " ").Split(" ")	'入力規則に設定されている範囲を分割し配列に格納
-						Dim SC As System.StringComparer = System.StringComparer.OrdinalIgnoreCase
-						Array.Sort(Item, SC)	'配列を並べ替えする
+						Array.Sort(Item, System.StringComparer.OrdinalIgnoreCase)	'配列を並べ替えする
 						For i As Integer = 0 To Item.Length - 1
-							Dim rcr As String = Regex.Replace(Item(i), "[^A-Za-z]", "")	'列アドレス取り出し
+							Dim column As String = Regex.Replace(Item(i), "[^A-Za-z]", "")	'列アドレス取り出し
 							' A reference without a row, such as "G:G", leaves an empty string
 							' here. The conversion then throws and the catch block fails the
 							' task.
 							Item(i) = Regex.Replace(Item(i), "[^0-9]", "")				'行アドレス取り出し
-							ret.AddResult(rcr = "G")
+							ret.AddResult(column = "G")
 							ret.AddResult(CType(Item(i), Integer) >= 14 AndAlso CType(Item(i), Integer) <= 18)
 						Next
 

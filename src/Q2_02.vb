@@ -14,7 +14,7 @@ Public Class Q2_02
 	''' </summary>
 	Protected Overrides Function Mark() As Boolean
 		Dim ret As New clsResult
-		Dim msg As String = ""
+		Dim xmlFolder As String = ""
 
 		Try
 			logger.Info("QE01")
@@ -63,7 +63,7 @@ Public Class Q2_02
 				ret.AddResult(targetWorksheet.ProtectDrawingObjects)										'[図形]が保護されている
 
 				'---- 以下はXMLから取得を行う ----
-				msg = ""
+				xmlFolder = ""
 				Dim xmlDoc As New XmlDocument
 				Dim xmlNameTable As XmlNameTable = xmlDoc.NameTable
 				Dim xMgr As New XmlNamespaceManager(xmlNameTable)
@@ -73,17 +73,17 @@ Public Class Q2_02
 				Dim ans = True
 
 				'フォルダ
-				msg = System.IO.Path.Combine(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName), "__" + targetWorkbook.Name)
+				xmlFolder = System.IO.Path.Combine(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName), "__" + targetWorkbook.Name)
 
 				'sheetProtectionタグにsaltValueがある場合はパスワードが設定されている
-				xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(msg, "xl\worksheets\sheet" & sheetNum & ".xml")))
+				xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(xmlFolder, "xl\worksheets\sheet" & sheetNum & ".xml")))
 
-				Dim worksheetnodes As XmlNodeList = xmlDoc.DocumentElement.GetElementsByTagName("sheetProtection")
-				If Not worksheetnodes Is Nothing Then
+				Dim protectionNodes As XmlNodeList = xmlDoc.DocumentElement.GetElementsByTagName("sheetProtection")
+				If Not protectionNodes Is Nothing Then
 					' An unprotected sheet has no sheetProtection element, so Item(0) is
 					' Nothing. The attribute lookup then throws and the task fails through the
 					' catch block.
-					If worksheetnodes.Item(0).Attributes("saltValue") IsNot Nothing Then
+					If protectionNodes.Item(0).Attributes("saltValue") IsNot Nothing Then
 						ans = False
 					End If
 				End If

@@ -14,8 +14,8 @@ Public Class Q2_05
 	''' </summary>
 	Protected Overrides Function Mark() As Boolean
 		Dim ret As New clsResult
-		Dim msg As String = ""
-		Dim tmp As Integer = 0
+		Dim xmlFolder As String = ""
+		Dim matchCount As Integer = 0
 
 		Try
 			logger.Info("QE01")
@@ -34,11 +34,11 @@ Public Class Q2_05
 				xMgr.AddNamespace("xl", "http://schemas.openxmlformats.org/spreadsheetml/2006/main")
 
 				'フォルダ
-				msg = System.IO.Path.Combine(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName), "__" & targetWorkbook.Name)
+				xmlFolder = System.IO.Path.Combine(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName), "__" & targetWorkbook.Name)
 
 				' If the xl\charts folder is absent, GetFiles throws and the task fails
 				' through the catch block.
-				Dim files = Directory.GetFiles(System.IO.Path.Combine(msg, "xl\charts"), "*", SearchOption.TopDirectoryOnly)
+				Dim files = Directory.GetFiles(System.IO.Path.Combine(xmlFolder, "xl\charts"), "*", SearchOption.TopDirectoryOnly)
 
 				For Each i In files
 					Dim FileName = IO.Path.GetFileName(i)
@@ -55,7 +55,7 @@ Public Class Q2_05
 						If targetWorksheet.Shapes.Item(i).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
 							Dim targetChart As Chart = CType(targetWorksheet.Shapes.Item(i).OLEFormat.Object, ChartObject).Chart
 							Dim targetSeriesCollection As SeriesCollection = targetChart.SeriesCollection()
-							If Directory.Exists(msg) Then
+							If Directory.Exists(xmlFolder) Then
 								' Every file from chartEx1 to chartExN is tried against the
 								' current chart, so the numbers must run without gaps.
 								For ii = 1 To ChartNum
@@ -66,11 +66,11 @@ Public Class Q2_05
 									' Starts at 1 for each file, and each matching name adds
 									' 1, so 3 means both names point at the right cells. A
 									' miss resets it to 0 before the next file.
-									tmp += 1
+									matchCount += 1
 									'ブックに定義されている名前XML
-									xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(msg, "xl\workbook.xml")))
+									xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(xmlFolder, "xl\workbook.xml")))
 									'チャートXML
-									xmlDoc2.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(msg, "xl\charts\chartEx" & ii & ".xml")))
+									xmlDoc2.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(xmlFolder, "xl\charts\chartEx" & ii & ".xml")))
 
 									Dim workbookNodes As XmlElement = xmlDoc.DocumentElement()
 									Dim chartNodes As XmlElement = xmlDoc2.DocumentElement()
@@ -88,19 +88,19 @@ Public Class Q2_05
 										'系列で使用されている名前が正しい範囲を参照していればカウントを１上げる
 										If definedNodes.Item(0).ChildNodes(definedName).Attributes("name").Value.Contains(NameDef_X) AndAlso
 										definedNodes.Item(0).ChildNodes(definedName).InnerText = "返品件数!$B$4:$B$8" Then
-											tmp += 1
+											matchCount += 1
 										ElseIf definedNodes.Item(0).ChildNodes(definedName).Attributes("name").Value.Contains(NameDef_y) AndAlso
 											definedNodes.Item(0).ChildNodes(definedName).InnerText = "返品件数!$C$4:$C$8" Then
-											tmp += 1
+											matchCount += 1
 										End If
 									Next
 									'判定
-									If tmp = 3 Then	'系列のX値と値の両方が正しい範囲を参照している
+									If matchCount = 3 Then	'系列のX値と値の両方が正しい範囲を参照している
 										ret.AddResult(True)
 										Res = True
 										Exit For
 									Else
-										tmp = 0
+										matchCount = 0
 									End If
 								Next
 								If Res = False Then

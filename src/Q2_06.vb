@@ -14,8 +14,7 @@ Public Class Q2_06
             If iSheetNumber > 0 Then
 
                 With CType(_Excel.App.ActiveWorkbook.Sheets(iSheetNumber), Excel._Worksheet)
-                    Dim xlConsolid As Microsoft.Office.Interop.Excel.XlConsolidationFunction = .ConsolidationFunction
-                    result.AddResult(xlConsolid = Excel.XlConsolidationFunction.xlSum)
+                    result.AddResult(.ConsolidationFunction = Excel.XlConsolidationFunction.xlSum)
 
                     ' Two layouts pass: C:D data with every option off, or B:D with headers where
                     ' top-row labels are on and links off. Option 2 is not checked in the second

@@ -60,10 +60,10 @@ Public Class Q2_07
             Dim book As Excel.Workbook = _Excel.App.ActiveWorkbook
             ' Reading VBProject throws when Excel blocks programmatic access to the VBA project,
             ' and the catch then marks the task wrong.
-            Dim vbCompList As VBIDE.VBComponents = CType(book.VBProject, VBIDE.VBProject).VBComponents
+            Dim vbCompList As VBIDE.VBComponents = book.VBProject.VBComponents
             If vbCompList.Count > 0 Then
 
-                Dim lines As List(Of String) = GetMacroCodeList(CType(book.VBProject, VBIDE.VBProject).VBComponents)
+                Dim lines As List(Of String) = GetMacroCodeList(book.VBProject.VBComponents)
 
                 result.AddResult(lines.Count > 0)
 

@@ -15,11 +15,9 @@ Public Class Q2_09
                 With CType(_Excel.App.ActiveWorkbook.Sheets(iSheetNumber), Excel._Worksheet)
                     Dim found As Boolean = False
                     Dim i As Integer
-                    Dim f As String
                     ' First pass: each cell in M4:M7 must match one A1-style SUMIFS. The first row
                     ' without a match ends the pass with found False.
                     For i = 4 To 7
-                        f = CStr(.Range("M" & i).Formula)
                         ' Sum range I. F is compared with M2 and D with column L of the row.
                         ' References are absolute or row-absolute, and the criteria may come in
                         ' either order: 2 × 4 × 2 × 2 = 32 forms per row. Example for row 5:

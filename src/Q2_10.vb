@@ -7,7 +7,7 @@ Public Class Q2_10
 
         '結果確認用結果セット
         Dim res As clsResult = New clsResult()
-        Dim ret As String = ""
+        Dim xmlFolder As String = ""
         Try
             logger.Info("QE01")
             Dim sheetNumber As Integer = 0
@@ -62,7 +62,7 @@ Public Class Q2_10
             res.AddResult(False)
             logger.Warn("QE03")
         Finally
-            clsExcelQuest.DeleteExcelXML(ret)
+            clsExcelQuest.DeleteExcelXML(xmlFolder)
         End Try
 
         logger.Info("QE02")

@@ -21,8 +21,8 @@ Public Class Q2_11
 
                 'WorkSheetに資料があった場合にのみチェック処理を実行
                 If (work_sheet.Shapes.Count > 0) Then
-                    Dim chartCount As Integer = work_sheet.Shapes.Count
-                    For index As Integer = 1 To chartCount
+                    Dim shapeCount As Integer = work_sheet.Shapes.Count
+                    For index As Integer = 1 To shapeCount
                         ' cnt restarts for every shape, so all three conditions must hold for the
                         ' same chart; the first such chart adds the only passing result and ends
                         ' the search.

@@ -8,7 +8,7 @@ Public Class Q2_12
 
         '結果確認用結果セット
         Dim res As clsResult = New clsResult()
-        Dim ret As String = ""
+        Dim xmlFolder As String = ""
         Try
             logger.Info("QE01")
 
@@ -50,13 +50,13 @@ Public Class Q2_12
                 Dim _xnsmgr As XmlNamespaceManager = New XmlNamespaceManager(xmlNameTable)
                 clsXml.AddNamespace(_xnsmgr)
                 _xnsmgr.AddNamespace("xl", "http://schemas.openxmlformats.org/spreadsheetml/2006/main")
-                ' The grouping limits are read from the workbook's XML parts in the folder ret
-                ' names. An empty ret ends marking with a fail before the closing log line.
-                ret = clsExcelQuest.WriteExcelXML(_Excel.App)
+                ' The grouping limits are read from the workbook's XML parts in the folder xmlFolder
+                ' names. An empty xmlFolder ends marking with a fail before the closing log line.
+                xmlFolder = clsExcelQuest.WriteExcelXML(_Excel.App)
 
-                If ret.Length <= 0 Then Return False
+                If xmlFolder.Length <= 0 Then Return False
 
-                reportXML.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(ret, "xl\pivotCache\pivotCacheDefinition1.xml")))
+                reportXML.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(xmlFolder, "xl\pivotCache\pivotCacheDefinition1.xml")))
                 ' Only the first rangePr in the first pivot cache definition is read; the grouping
                 ' must end at 5500 and step by 1000.
                 res.AddResult(reportXML.DocumentElement.GetElementsByTagName("rangePr").Item(0).Attributes("endNum").Value = "5500")

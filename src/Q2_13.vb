@@ -10,7 +10,7 @@ Public Class Q2_13
         Dim sheetNumber As Integer = 0
         ' Expected displayed text of C4 to C48 in order, 45 entries indexed by row - 4; row 4 must
         ' show Apr-2022 and row 17 Sep-2022.
-        Dim dateArrayList As String() = {
+        Dim expectedTexts As String() = {
         "Apr-2022", "Apr-2023", "Apr-2023", "Apr-2023", "Apr-2023", "Apr-2021", "Apr-2021", "Apr-2022", "Apr-2023", "Apr-2023",
         "Apr-2023", "Apr-2024", "Apr-2021", "Sep-2022", "Apr-2022", "Apr-2023", "Apr-2021", "Apr-2021", "Apr-2021", "Apr-2022",
         "Apr-2022", "Apr-2022", "Apr-2023", "Apr-2023", "Apr-2023", "Apr-2023", "Apr-2024", "Apr-2024", "Apr-2021", "Apr-2021",
@@ -28,7 +28,6 @@ Public Class Q2_13
                 Dim work_sheet As Microsoft.Office.Interop.Excel._Worksheet
                 work_sheet = _Excel.App.ActiveWorkbook.Sheets(sheetNumber)
                 Dim intChangeFrom As Integer = 0
-                Dim destination As String = Replace(work_sheet.Range("C4").Formula, " ", "")
                 Dim target As String = work_sheet.Range("C4").NumberFormat
                 ' C4's format picks which of the four accepted formats every row must then share.
                 ' Any other format leaves intChangeFrom at 0, so only the displayed text is
@@ -60,7 +59,7 @@ Public Class Q2_13
 
                     ' Text is what Excel displays, so a different format or a column too narrow
                     ' changes it even when the stored date is right.
-                    res.AddResult(work_sheet.Range("C" & row).Text.Equals(dateArrayList(row - 4)))
+                    res.AddResult(work_sheet.Range("C" & row).Text.Equals(expectedTexts(row - 4)))
                     'trueの間だけチェックする
                     If Not res.IsRight Then
                         Exit For

@@ -27,7 +27,7 @@ Public Class Q2_17
                 Dim ssheet As _Worksheet
                 ssheet = xlBook1.Sheets(sheetNumber)
 
-                Dim strangearray As String() = {
+                Dim expectedDates As String() = {
                     "2024/3/20(水)",
                     "2024/3/27(水)",
                     "2024/4/3(水)",
@@ -50,7 +50,7 @@ Public Class Q2_17
                 For i = 0 To 15
                     ' Comparing the displayed text checks the value and the format together. For
                     ' example, the first row must show 2024/3/20(水).
-                    result.AddResult(ssheet.Range("C" & i + 4).Text = strangearray(i))
+                    result.AddResult(ssheet.Range("C" & i + 4).Text = expectedDates(i))
 
                     ' The "aaa" code shows the short Japanese weekday. A date built by a formula
                     ' fails even when it displays correctly.

@@ -53,20 +53,16 @@ Public Class Q2_18
     ''' </summary>
     Public Overrides Sub AfterProject(isTask As Boolean)
         Try
-            Dim BasePath = System.IO.Path.Combine(
-           System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory),
-           clsMos._StudyDocumentsFolderName,
-           clsMos._StudyFolderName)
             Dim historypath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
             Dim exam = velrovikExam
             Dim filepath = "regiq2-4-1.txt"
             If exam.ExamEnd = False Then 'History Folder
-                Dim sr = _Excel.App.ErrorCheckingOptions.NumberAsText
-                If IsNothing(sr) = False Then
+                Dim numberAsTextOn = _Excel.App.ErrorCheckingOptions.NumberAsText
+                If IsNothing(numberAsTextOn) = False Then
                     ' Shift_JIS matches the encoding BeforeProject reads with. The file is
                     ' overwritten, not appended.
                     Dim sw As New StreamWriter(Path.Combine(historypath, filepath), False, System.Text.Encoding.GetEncoding("shift_jis"))
-                    sw.Write(CBool(sr))
+                    sw.Write(numberAsTextOn)
                     sw.Close()
                 End If
             Else
@@ -87,10 +83,6 @@ Public Class Q2_18
     ''' Removes the saved state so that the next session starts from the default.
     ''' </summary>
     Public Overrides Sub AfterClose()
-        Dim BasePath = System.IO.Path.Combine(
-           System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory),
-           clsMos._StudyDocumentsFolderName,
-           clsMos._StudyFolderName)
         Dim historypath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
         Dim filepath = "regiq2-4-1.txt"
 
@@ -112,10 +104,6 @@ Public Class Q2_18
             ' The task is to turn the check off. CInt(False) is 0 and CInt(True) is -1.
             result.AddResult(CInt(NumberAsText) = 0)
 
-            Dim BasePath = System.IO.Path.Combine(
-           System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory),
-           clsMos._StudyDocumentsFolderName,
-           clsMos._StudyFolderName)
             Dim historypath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
             Dim exam = velrovikExam
             If IO.Directory.Exists(historypath) = False Then
@@ -123,11 +111,11 @@ Public Class Q2_18
             End If
             ' Saving here as well keeps the file in step with the option that was just marked.
             If exam.ExamEnd = False Then
-                Dim sr = _Excel.App.ErrorCheckingOptions.NumberAsText
-                If IsNothing(sr) = False Then
+                Dim numberAsTextOn = _Excel.App.ErrorCheckingOptions.NumberAsText
+                If IsNothing(numberAsTextOn) = False Then
                     Dim filepath = "regiq2-4-1.txt"
                     Dim sw As New StreamWriter(Path.Combine(historypath, filepath), False, System.Text.Encoding.GetEncoding("shift_jis"))
-                    sw.Write(CBool(sr))
+                    sw.Write(numberAsTextOn)
                     sw.Close()
                 End If
             End If

@@ -67,7 +67,6 @@ Public Class Q2_20
                             End If
 
                             Dim chart As New System.Xml.XmlDocument
-                            Dim xmlchart As New System.Xml.XmlDocument
 
                             Dim nametableChart As Xml.XmlNameTable = chart.NameTable
                             Dim xmlNamespaceChart As Xml.XmlNamespaceManager = New Xml.XmlNamespaceManager(nametableChart)

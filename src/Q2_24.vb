@@ -11,7 +11,6 @@ Public Class Q2_24
             logger.Info("QE01")
             sheet = Me.findSheetNumber("月別")
             If sheet > 0 Then
-                Dim Book As _Workbook = _Excel.App.ActiveWorkbook
                 With CType(_Excel.App.ActiveWorkbook.Sheets(sheet), _Worksheet)
                     Dim shapeCntChart As Integer = 0
                     Dim chartObj As ChartObject
