@@ -14,12 +14,12 @@ Public Class Q3_01
             If sheet > 0 Then
                 With CType(_Excel.App.ActiveWorkbook.Sheets(sheet), _Worksheet)
                     For i = 4 To 13
-                        Dim vls() As String = {"[@時差]", "H" & i}
-                        Dim hors() As String = {"$K$4:$L$6", "K$4:L$6"}
-                        Dim xlok() As String = {"[@時差]", "H" & i}
-                        Dim xloks() As String = {"特別休暇表[時差]", "$K$4:$K$6", "K$4:K$6"}
-                        Dim xlokds() As String = {"特別休暇表[日数]", "$L$4:$L$6", "L$4:L$6"}
-                        Dim tfs() As String = {"1", "-1", "2", ""}
+                        Dim vlookupValues() As String = {"[@時差]", "H" & i}
+                        Dim vlookupTables() As String = {"$K$4:$L$6", "K$4:L$6"}
+                        Dim xlookupValues() As String = {"[@時差]", "H" & i}
+                        Dim xlookupArrays() As String = {"特別休暇表[時差]", "$K$4:$K$6", "K$4:K$6"}
+                        Dim xlookupReturnArrays() As String = {"特別休暇表[日数]", "$L$4:$L$6", "L$4:L$6"}
+                        Dim searchModes() As String = {"1", "-1", "2", ""}
                         ' Spaces are removed before splitting, so ", 2" and ",2" both give "2".
                         Dim strBase As String = .Range("I" & i).Formula.Replace(" ", "")
                         ' Splitting on every comma gives one part per argument. The last part
@@ -27,8 +27,8 @@ Public Class Q3_01
                         ' gives "=VLOOKUP([@時差]", "$K$4:$L$6" and "2)".
                         Dim argResults() As String = Split(strBase, ",")
                         If clsOfficeQuest.BeginWith(.Range("I" & i).Formula, "=VLOOKUP(") Then
-                            result.AddResult(vls.Contains(argResults(0).Replace("=VLOOKUP(", "")))
-                            result.AddResult(hors.Contains(argResults(1)))
+                            result.AddResult(vlookupValues.Contains(argResults(0).Replace("=VLOOKUP(", "")))
+                            result.AddResult(vlookupTables.Contains(argResults(1)))
                             ' "2)" covers the case where the column index is the last argument.
                             result.AddResult(argResults(2) = "2" OrElse argResults(2) = "2)")
                             If argResults.Length = 4 Then
@@ -44,16 +44,16 @@ Public Class Q3_01
                         ElseIf clsOfficeQuest.BeginWith(.Range("I" & i).Formula, "=XLOOKUP(") Then
                             ' XLOOKUP needs at least five parts. With fewer, the indexing below
                             ' throws and the Catch marks the task wrong.
-                            result.AddResult(xlok.Contains(argResults(0).Replace("=XLOOKUP(", "")))
-                            result.AddResult(xloks.Contains(argResults(1)))
-                            result.AddResult(xlokds.Contains(argResults(2)))
+                            result.AddResult(xlookupValues.Contains(argResults(0).Replace("=XLOOKUP(", "")))
+                            result.AddResult(xlookupArrays.Contains(argResults(1)))
+                            result.AddResult(xlookupReturnArrays.Contains(argResults(2)))
                             ' The if_not_found argument must be left empty between its commas.
                             result.AddResult(argResults(3) = "")
                             result.AddResult(argResults(4) = "-1" OrElse argResults(4) = "-1)")
                             If argResults.Length = 6 Then
                                 argResults(5) = argResults(5).Replace(")", "")
                                 ' The search mode, when given, must be 1, -1 or 2, or left empty.
-                                result.AddResult(tfs.Contains(argResults(5)))
+                                result.AddResult(searchModes.Contains(argResults(5)))
                             End If
                         Else
                             result.AddResult(False)

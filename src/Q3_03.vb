@@ -33,7 +33,7 @@ Public Class Q3_03
                         )
                     result.AddResult(
                         _
-                        Not (CompFormula(.Range("D4").Formula, "=RANDARRAY(10,5,1,3,0)"))
+                        Not CompFormula(.Range("D4").Formula, "=RANDARRAY(10,5,1,3,0)")
                         )
                     result.AddResult(
                         _

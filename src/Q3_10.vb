@@ -24,9 +24,9 @@ Public Class Q3_10
             Dim judgeFlg As Boolean = True
             For cnt As Integer = 1 To book.VBProject.VBComponents.Count
                 With book.VBProject.VBComponents.Item(cnt).CodeModule
-                    For strStartLine As Integer = 1 To .CountOfLines
+                    For lineNo As Integer = 1 To .CountOfLines
                         Dim kind As VBIDE.vbext_ProcKind = Nothing
-                        If .ProcOfLine(strStartLine, kind) = "売上降順" Then
+                        If .ProcOfLine(lineNo, kind) = "売上降順" Then
                             judgeFlg = False
                         End If
                     Next

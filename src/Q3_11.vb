@@ -42,11 +42,11 @@ Public Class Q3_11
                 If wRowCount <> 6 Then
                     wRes.AddResult(False)
                 End If
-                Dim wRows As Integer
+                Dim wLastRow As Integer
                 ' The body starts at row 5, so the loop covers rows 5 to 5 + count - 1. For
                 ' example, 6 rows gives rows 5 to 10.
-                wRows = wRowCount - 1 + 5
-                For i = 5 To wRows
+                wLastRow = wRowCount - 1 + 5
+                For i = 5 To wLastRow
                     ' The format string must contain both "#,##0" and "@_" somewhere. Their order
                     ' is not checked.
                     wRes.AddResult(CStr(wSheet.Range("B" & i).NumberFormat).IndexOf("#,##0") >= 0 AndAlso

@@ -20,20 +20,16 @@ Public Class Q3_12
             Dim wCaches As Excel.SlicerCaches
             wCaches = _Excel.App.ActiveWorkbook.SlicerCaches
 
-            Dim intTotal As Integer
-            intTotal = 0
-
-            For Each slicehCache As Excel.SlicerCache In wCaches
-                For Each itemSlicer As Excel.Slicer In slicehCache.Slicers
+            For Each slicerCache As Excel.SlicerCache In wCaches
+                For Each itemSlicer As Excel.Slicer In slicerCache.Slicers
                     ' Slicers on any other sheet are skipped entirely.
                     If CType(itemSlicer.Parent, Excel.Worksheet).Name = "タイトル別" Then
                         wRes.AddResult(itemSlicer.Name = "支店")
                         ' The first two visible items must be 東北 then 北陸, in that order. A cache
                         ' with fewer visible items throws, and the catch records that as a
                         ' failure.
-                        wRes.AddResult(slicehCache.VisibleSlicerItems(1).Value = "東北")
-                        wRes.AddResult(slicehCache.VisibleSlicerItems(2).Value = "北陸")
-                        intTotal += 1
+                        wRes.AddResult(slicerCache.VisibleSlicerItems(1).Value = "東北")
+                        wRes.AddResult(slicerCache.VisibleSlicerItems(2).Value = "北陸")
                     End If
                 Next
             Next

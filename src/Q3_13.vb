@@ -61,13 +61,12 @@ Public Class Q3_13
                         ' An sqref such as "D4:D15" becomes {"D4", "D15"}, and a space-separated
                         ' list splits the same way. Every endpoint is checked on its own.
                         Dim wSeqrefs As String() = wNodes.Item(0).Attributes("sqref").Value.Replace(":", " ").Split(" "c)
-                        Dim sc As StringComparer = StringComparer.OrdinalIgnoreCase
-                        Array.Sort(Of String)(wSeqrefs, sc)
+                        Array.Sort(Of String)(wSeqrefs, StringComparer.OrdinalIgnoreCase)
 
                         For i As Integer = 0 To wSeqrefs.Length - 1
-                            Dim colum As String = Regex.Replace(wSeqrefs(i), "[^A-Za-z]", "")
+                            Dim column As String = Regex.Replace(wSeqrefs(i), "[^A-Za-z]", "")
                             wSeqrefs(i) = Regex.Replace(wSeqrefs(i), "[^0-9]", "")
-                            wRes.AddResult(colum = "D")
+                            wRes.AddResult(column = "D")
                             ' Each endpoint must lie in rows 4 to 15. An endpoint with no digits
                             ' makes CInt throw, which is caught as a failure.
                             wRes.AddResult(CInt(wSeqrefs(i)) >= 4 AndAlso CInt(wSeqrefs(i)) <= 15)

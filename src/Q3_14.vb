@@ -28,23 +28,23 @@ Public Class Q3_14
 
                 ' These are the expected column C values. Rows 4 and 5 rise by 17 per column and
                 ' row 6 by 20. For example, column D expects 484, 392 and 330.
-                Dim intDate As Integer = 467
-                Dim intWidth As Integer = 375
-                Dim intHeight As Integer = 310
+                Dim expectedRow4 As Integer = 467
+                Dim expectedRow5 As Integer = 375
+                Dim expectedRow6 As Integer = 310
 
                 Dim objColum As String() = {"C", "D", "E", "F"}
 
                 For i As Integer = 0 To objColum.Length - 1
                     ' The cell must hold a plain number. A formula or text makes CInt throw, which
                     ' is caught as a failure.
-                    wRes.AddResult(CInt(wSheet.Range(objColum(i) & "4").Formula) = intDate)
-                    wRes.AddResult(CInt(wSheet.Range(objColum(i) & "5").Formula) = intWidth)
-                    intDate += 17
-                    intWidth += 17
-                    ' Row 6 is compared before intHeight is stepped, while rows 4 and 5 are
+                    wRes.AddResult(CInt(wSheet.Range(objColum(i) & "4").Formula) = expectedRow4)
+                    wRes.AddResult(CInt(wSheet.Range(objColum(i) & "5").Formula) = expectedRow5)
+                    expectedRow4 += 17
+                    expectedRow5 += 17
+                    ' Row 6 is compared before expectedRow6 is stepped, while rows 4 and 5 are
                     ' stepped just above.
-                    wRes.AddResult(CInt(wSheet.Range(objColum(i) & "6").Formula) = intHeight)
-                    intHeight += 20
+                    wRes.AddResult(CInt(wSheet.Range(objColum(i) & "6").Formula) = expectedRow6)
+                    expectedRow6 += 20
                     ' The format must be exactly "yyyy/m"; any other date format fails.
                     wRes.AddResult(CStr(wSheet.Range("" & objColum(i) & "3").NumberFormat) = "yyyy/m")
                 Next

@@ -38,12 +38,11 @@ Public Class Q3_15
                 wreg.LoadXml(My.Computer.FileSystem.ReadAllText(
                              Path.Combine(wTempPath,
                                           "xl\workbook.xml")))
-                Dim eleBase As Xml.XmlElement = wreg.DocumentElement
-                Dim eleSub As Xml.XmlElement = eleBase.GetElementsByTagName("calcPr").Item(0)
+                Dim calcPrElement As Xml.XmlElement = wreg.DocumentElement.GetElementsByTagName("calcPr").Item(0)
                 ' The value "autoNoTable" means automatic except for data tables. If calcPr is
                 ' absent, Item(0) is Nothing and GetAttribute throws, which is caught as a
                 ' failure.
-                wRes.AddResult(eleSub.GetAttribute("calcMode") = "autoNoTable")
+                wRes.AddResult(calcPrElement.GetAttribute("calcMode") = "autoNoTable")
             Else
                 wRes.AddResult(False)
             End If

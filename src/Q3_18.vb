@@ -69,10 +69,10 @@ Public Class Q3_18
 
                             ' The first Relationship in the rels part is taken as the link to this
                             ' table's cache definition.
-                            Dim defNodes As XmlNodeList = relXmlDoc.DocumentElement.GetElementsByTagName("Relationship")
-                            Dim defNode As XmlNode = defNodes.Item(0)
+                            Dim relNodes As XmlNodeList = relXmlDoc.DocumentElement.GetElementsByTagName("Relationship")
+                            Dim relNode As XmlNode = relNodes.Item(0)
 
-                            Dim target As String = defNode.Attributes("Target").Value
+                            Dim target As String = relNode.Attributes("Target").Value
                             ' The Target keeps only the file name after "pivotCache/". For
                             ' example, "../pivotCache/pivotCacheDefinition1.xml" becomes
                             ' "pivotCacheDefinition1.xml".

@@ -48,10 +48,9 @@ Public Class Q3_20
     Public Overrides Sub AfterProject(isTask As Boolean)
         MyBase.AfterProject(isTask)
 
-        Dim studyFolder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
         Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
         Dim txtFileName As String = "regiq3-5-1.txt"
-        Dim jsonFilePath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "userSettings.xml")
+        Dim userSettingsPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "userSettings.xml")
         Dim VBAWarningsValue As String = ""
 
         Dim frmExam As velrovikExam = velrovikExam
@@ -73,7 +72,7 @@ Public Class Q3_20
 
             ' The user's own setting comes from userSettings.xml. When that gives an empty string,
             ' 2 is written.
-            VBAWarningsValue = clsCommon.ReadUserSettingsXml(jsonFilePath, "VBAWarnings")
+            VBAWarningsValue = clsCommon.ReadUserSettingsXml(userSettingsPath, "VBAWarnings")
 
             If VBAWarningsValue <> "" Then
                 clsCommon.SetRegValue(clsMos.OfficeSecurityKey, "VBAWarnings", VBAWarningsValue, RegistryValueKind.DWord)
@@ -81,7 +80,7 @@ Public Class Q3_20
                 clsCommon.SetRegValue(clsMos.OfficeSecurityKey, "VBAWarnings", 2, RegistryValueKind.DWord)
             End If
         Else
-            VBAWarningsValue = clsCommon.ReadUserSettingsXml(jsonFilePath, "VBAWarnings")
+            VBAWarningsValue = clsCommon.ReadUserSettingsXml(userSettingsPath, "VBAWarnings")
 
             If VBAWarningsValue <> "" Then
                 clsCommon.SetRegValue(clsMos.OfficeSecurityKey, "VBAWarnings", VBAWarningsValue, RegistryValueKind.DWord)
@@ -103,7 +102,6 @@ Public Class Q3_20
     Public Overrides Sub AfterClose()
         MyBase.AfterClose()
 
-        Dim studyFolder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
         Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
         Dim txtFileName As String = "regiq3-5-1.txt"
 
@@ -123,7 +121,6 @@ Public Class Q3_20
             ' instead of throwing.
             result.AddResult(CInt(VBAWarningsValue) = 4)
 
-            Dim studyFolder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
             Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
 
             ' Mark also saves the current value, the same way AfterProject does, so the backup

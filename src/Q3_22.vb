@@ -17,12 +17,12 @@ Public Class Q3_22
             Dim sn As Integer = Me.findSheetNumber("売上分析")
             If 0 < sn Then
                 Dim oSheet As Excel._Worksheet = CType(_Excel.App.ActiveWorkbook.Sheets(sn), Excel._Worksheet)
-                Dim _pivot12 As Excel.PivotTable = oSheet.PivotTables(1)
-                Dim _pFieldSum As Excel.PivotField = _pivot12.PivotFields("合計 / 粗利率")
+                Dim pivot As Excel.PivotTable = oSheet.PivotTables(1)
+                Dim _pFieldMargin As Excel.PivotField = pivot.PivotFields("合計 / 粗利率")
 
                 ' Eleven data body rows are expected. A different count only adds a failed result,
                 ' and the remaining checks still run.
-                If _pivot12.DataBodyRange.Rows.Count <> 11 Then
+                If pivot.DataBodyRange.Rows.Count <> 11 Then
                     oResult.AddResult(0)
                 End If
 
@@ -33,14 +33,14 @@ Public Class Q3_22
 
                 oResult.AddResult(oSheet.Range("D15").NumberFormat.ToString() = "General")
 
-                Dim _pFieldCnt As Excel.PivotField = _pivot12.PivotFields("合計 / 注文数")
-                Dim _pFieldSale As Excel.PivotField = _pivot12.PivotFields("合計 / 売上金額")
+                Dim _pFieldCnt As Excel.PivotField = pivot.PivotFields("合計 / 注文数")
+                Dim _pFieldSale As Excel.PivotField = pivot.PivotFields("合計 / 売上金額")
 
 
                 '値エリア - 1 つ目の項目が"注文数"、2 つ目の項目が"売上金額"、3 つ目の項目が"粗利率"
-                oResult.AddResult(_pFieldCnt.Position < _pFieldSale.Position AndAlso _pFieldSale.Position < _pFieldSum.Position)
+                oResult.AddResult(_pFieldCnt.Position < _pFieldSale.Position AndAlso _pFieldSale.Position < _pFieldMargin.Position)
                 ' The 粗利率 value field must summarise by Sum.
-                oResult.AddResult(_pFieldSum.Function() = Excel.XlConsolidationFunction.xlSum)
+                oResult.AddResult(_pFieldMargin.Function() = Excel.XlConsolidationFunction.xlSum)
                 ' Pivot cells hold values, not formulas, so Formula returns each stored number as
                 ' text. The match is exact to every digit shown, and any change in the source data
                 ' breaks it.
