@@ -17,7 +17,6 @@ Public Class Q4_01
             logger.Info("QE01")
             Dim sn As Integer = Me.findSheetNumber("2024上期")
             If 0 < sn Then
-                Dim book As Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim oSheet As Excel._Worksheet = CType(_Excel.App.ActiveWorkbook.Sheets(sn), Excel._Worksheet)
 
                 'ホーム→条件付き書式→条件付き書式ルールの管理→
@@ -41,7 +40,7 @@ Public Class Q4_01
 
                 ' Type 2 is xlExpression, meaning the rule is driven by the formula checked above
                 ' rather than by a cell-value comparison.
-                oResult.AddResult(oFormatCondition.Type = 2)
+                oResult.AddResult(oFormatCondition.Type = Excel.XlFormatConditionType.xlExpression)
 
                 'フォント：色 自動　を選択（=黒）
                 oResult.AddResult(IsDBNull(oFormatCondition.Font.Color) OrElse (CType(oFormatCondition.Font.Color, Integer) = 0))
@@ -56,21 +55,21 @@ Public Class Q4_01
                 oResult.AddResult(oFormatCondition.AppliesTo.Columns.Count = 6)
                 oResult.AddResult(oFormatCondition.AppliesTo.Rows.Count = 9)
                 If 0 <> oSheet.Range("I4：K12").FormatConditions.Count Then
-                    oResult.AddResult(0)
+                    oResult.AddResult(False)
                 End If
                 If 0 <> oSheet.Range("C13：K13").FormatConditions.Count Then
-                    oResult.AddResult(0)
+                    oResult.AddResult(False)
                 End If
                 ' Sheet-wide counts of one mean the rule above is the only one on the sheet, so
                 ' extra or duplicated rules fail.
                 oResult.AddResult(oSheet.Columns.FormatConditions.Count = 1)
                 oResult.AddResult(oSheet.Rows.FormatConditions.Count = 1)
             Else
-                oResult.AddResult(0)
+                oResult.AddResult(False)
             End If
         Catch ex As Exception
             logger.Warn("QE03")
-            oResult.AddResult(0)
+            oResult.AddResult(False)
         End Try
         logger.Info("QE02")
         Return oResult.IsRight

@@ -25,7 +25,7 @@ Public Class Q4_07
                     result.AddResult(pivot.SourceData = "利用履歴")
                     ' Each lookup throws if the learner renamed or removed that field. The Catch
                     ' then records a failure, so every field below must still exist.
-                    Dim f消費税込 As PivotField = pivot.PivotFields("合計 / 税込代金")
+                    Dim f合計税込代金 As PivotField = pivot.PivotFields("合計 / 税込代金")
                     Dim f利用日 As PivotField = pivot.PivotFields("利用日")
                     Dim f会員No As PivotField = pivot.PivotFields("会員No.")
                     Dim f氏名 As PivotField = pivot.PivotFields("氏名")
@@ -33,12 +33,12 @@ Public Class Q4_07
                     Dim f会員種別 As PivotField = pivot.PivotFields("会員種別")
                     Dim f利用区分 As PivotField = pivot.PivotFields("利用区分")
                     Dim f利用代金 As PivotField = pivot.PivotFields("利用代金")
-                    Dim fMc As PivotField = pivot.PivotFields("消費税")
-                    Dim f消費税 As PivotField = pivot.PivotFields("税込代金")
+                    Dim f消費税 As PivotField = pivot.PivotFields("消費税")
+                    Dim f税込代金 As PivotField = pivot.PivotFields("税込代金")
 
                     ' 利用区分 must be the row field, 利用日 the column field, and only the summed 税込代金 a
                     ' data field. Every other source field must be left out of the layout.
-                    result.AddResult(f消費税込.Orientation = XlPivotFieldOrientation.xlDataField)
+                    result.AddResult(f合計税込代金.Orientation = XlPivotFieldOrientation.xlDataField)
                     result.AddResult(f利用日.Orientation = XlPivotFieldOrientation.xlColumnField)
                     result.AddResult(f会員No.Orientation = XlPivotFieldOrientation.xlHidden)
                     result.AddResult(f氏名.Orientation = XlPivotFieldOrientation.xlHidden)
@@ -46,8 +46,8 @@ Public Class Q4_07
                     result.AddResult(f会員種別.Orientation = XlPivotFieldOrientation.xlHidden)
                     result.AddResult(f利用区分.Orientation = XlPivotFieldOrientation.xlRowField)
                     result.AddResult(f利用代金.Orientation = XlPivotFieldOrientation.xlHidden)
-                    result.AddResult(fMc.Orientation = XlPivotFieldOrientation.xlHidden)
                     result.AddResult(f消費税.Orientation = XlPivotFieldOrientation.xlHidden)
+                    result.AddResult(f税込代金.Orientation = XlPivotFieldOrientation.xlHidden)
                     result.AddResult(targetSheet.Range("A2").Formula = "")
                     result.AddResult(targetSheet.Range("A3").Text = "合計 / 税込代金")
                     result.AddResult(targetSheet.Range("B3").Text = "列ラベル")

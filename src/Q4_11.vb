@@ -26,19 +26,19 @@ Public Class Q4_11
                 With _Excel.App.ActiveWorkbook
                     Dim targetSheet As _Worksheet = CType(.Sheets(targetSheetIndex), _Worksheet)
                     Dim chartCount As Integer = 0
-                    Dim pivotFieldCount As Integer = 0
+                    Dim pointCount As Integer = 0
                     For Each s As Shape In targetSheet.Shapes
                         If s.Type = MsoShapeType.msoChart Then
                             ' The count restarts for every chart, so the final check uses the value
                             ' left by the last chart visited.
-                            pivotFieldCount = 0
+                            pointCount = 0
                             chartCount += 1
                             ' A chart that is not based on a pivot table has no PivotLayout, so
                             ' the line that reads its pivot table throws and the task fails.
                             Dim targetChart As Chart = CType(s.OLEFormat.Object, ChartObject).Chart
 
                             If targetChart.ChartType = XlChartType.xlColumnClustered Then
-                                pivotFieldCount += 1
+                                pointCount += 1
                             End If
                             Dim pv As PivotTable = targetChart.PivotLayout.PivotTable
 
@@ -71,17 +71,17 @@ Public Class Q4_11
                                     ' 店舗名　ページフィルタ
                                     If pvItem.Position = 1 AndAlso
                                     pvProduct.Position = 2 Then
-                                        pivotFieldCount += 1
+                                        pointCount += 1
                                     End If
 
                                     If pvItem.LayoutSubtotalLocation = XlSubtototalLocationType.xlAtTop AndAlso
                                         pvProduct.LayoutSubtotalLocation = XlSubtototalLocationType.xlAtTop Then
-                                        pivotFieldCount += 1
+                                        pointCount += 1
                                     End If
 
                                     If pvItem.Name = "分類名" AndAlso
                                         pvProduct.Name = "商品コード" Then
-                                        pivotFieldCount += 1
+                                        pointCount += 1
                                     End If
 
                                     Dim result5 As Boolean = True
@@ -108,7 +108,7 @@ Public Class Q4_11
                                         End If
                                     End If
                                     If result5 Then
-                                        pivotFieldCount += 1
+                                        pointCount += 1
                                     End If
 
 
@@ -120,7 +120,7 @@ Public Class Q4_11
                             End If
                         End If
                     Next
-                    result.AddResult(pivotFieldCount = 5 AndAlso chartCount = 1)
+                    result.AddResult(pointCount = 5 AndAlso chartCount = 1)
                 End With
             Else
                 result.AddResult(False)

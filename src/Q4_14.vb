@@ -22,38 +22,38 @@ Public Class Q4_14 : Inherits Q4Base
             'フラグ確認
             If _SheetNumber > 0 Then
                 '読み取り専用シートに保護無し
-                Dim Workgoik As Microsoft.Office.Interop.Excel.Workbook = _Excel.App.ActiveWorkbook
+                Dim book As Microsoft.Office.Interop.Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim Xlsheetdata As Microsoft.Office.Interop.Excel.Worksheet = _Excel.App.ActiveWorkbook.Sheets(_SheetNumber)
-                Dim ranjenashi As Boolean = True
+                Dim editRangeOk As Boolean = True
                 Dim xmlbook As New XmlDocument()
                 Dim xmlNameTable As XmlNameTable = xmlbook.NameTable
                 Dim _nameSpace As New XmlNamespaceManager(xmlNameTable)
                 clsXml.AddNamespace(_nameSpace)
                 'XMLファイルを開く
-                _path = System.IO.Path.Combine(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName), "__" & Workgoik.Name)
+                _path = System.IO.Path.Combine(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName), "__" & book.Name)
                 ' When the unpacked folder is missing, no check is added here.
                 If Directory.Exists(_path) Then
-                    xmlbook.LoadXml(My.Computer.FileSystem.ReadAllText((Path.Combine(_path, "xl\worksheets\sheet" & _SheetNumber & ".xml"))))
+                    xmlbook.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(_path, "xl\worksheets\sheet" & _SheetNumber & ".xml")))
                     'シート保護
                     Dim root As XmlElement = xmlbook.DocumentElement
-                    Dim rangesheet1 = root.GetElementsByTagName("protectedRanges")
+                    Dim protectedRanges = root.GetElementsByTagName("protectedRanges")
                     Dim xmlsheet = root.GetElementsByTagName("sheetProtection")
                     '編集可能範囲の設定
-                    If rangesheet1.Item(0).LastChild.LocalName <> "protectedRange" Then
-                        ranjenashi = False
+                    If protectedRanges.Item(0).LastChild.LocalName <> "protectedRange" Then
+                        editRangeOk = False
                     Else
 
                         ' Only the first range is compared, and its sqref must be exactly "E4:E7".
-                        _Result.AddResult((rangesheet1.Item(0).ChildNodes(0).Attributes("sqref").Value = "E4:E7"))
+                        _Result.AddResult(protectedRanges.Item(0).ChildNodes(0).Attributes("sqref").Value = "E4:E7")
 
                     End If
                     '編集のセキュリティ設定
-                    If rangesheet1.Item(0).ChildNodes(0).Attributes("hashValue") Is Nothing Or rangesheet1.Item(0).ChildNodes(0).Attributes("saltValue") Is Nothing Then
-                        ranjenashi = False
+                    If protectedRanges.Item(0).ChildNodes(0).Attributes("hashValue") Is Nothing Or protectedRanges.Item(0).ChildNodes(0).Attributes("saltValue") Is Nothing Then
+                        editRangeOk = False
                     End If
                     'シート保護を標準に戻す
                     _Result.AddResult(xmlsheet.Count() = 0)
-                    _Result.AddResult(ranjenashi)
+                    _Result.AddResult(editRangeOk)
                     ' The live test runs only when every check so far has passed.
                     If _Result.IsRight = True Then
                         Try

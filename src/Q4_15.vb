@@ -38,7 +38,7 @@ Public Class Q4_15 : Inherits Q4Base
             End If
 
             ' Recording still running fails even when the code matches.
-            _Result.AddResult(Not (_Excel.IsMacroRecording()))
+            _Result.AddResult(Not _Excel.IsMacroRecording())
 
         Catch ex As Exception
             logger.Warn("QE03")

@@ -13,7 +13,6 @@ Public Class Q4_16 : Inherits Q4Base
             Dim _SheetNumber As Integer = findSheetNumber("販売分析")
             If _SheetNumber > 0 Then
 
-                Dim _Book As Microsoft.Office.Interop.Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim _Sheet As Microsoft.Office.Interop.Excel.Worksheet = _Excel.App.ActiveWorkbook.Sheets(_SheetNumber)
                 _data = 23001
                 ' B4:B103 must hold 23001 through 23100: row a expects 23001 + (a - 4), e.g. B103

@@ -54,47 +54,47 @@ Public Class Q4_17 : Inherits Q4Base
                                         ' First point: the chart type matches.
                                         _chartlednum += 1
                                         ''workbook読み込み
-                                        xmlbook.LoadXml(My.Computer.FileSystem.ReadAllText((Path.Combine(_path, "xl\workbook.xml"))))
-                                        xmldata.LoadXml(My.Computer.FileSystem.ReadAllText((Path.Combine(_path, "xl\charts\chartEx" & a3 & ".xml"))))
+                                        xmlbook.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(_path, "xl\workbook.xml")))
+                                        xmldata.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(_path, "xl\charts\chartEx" & a3 & ".xml")))
                                         Dim root As XmlElement = xmlbook.DocumentElement
-                                        Dim rangesheet1 As XmlElement = xmldata.DocumentElement
-                                        Dim rangesheet = root.GetElementsByTagName("definedNames")
+                                        Dim chartExRoot As XmlElement = xmldata.DocumentElement
+                                        Dim definedNames = root.GetElementsByTagName("definedNames")
                                         '系列データ
-                                        Dim sohenn1 = rangesheet1.GetElementsByTagName("cx:numDim")
-                                        Dim sohenn = rangesheet1.GetElementsByTagName("cx:binning")
+                                        Dim numDims = chartExRoot.GetElementsByTagName("cx:numDim")
+                                        Dim binnings = chartExRoot.GetElementsByTagName("cx:binning")
                                         '階級数
-                                        Dim sohenn3 = rangesheet1.GetElementsByTagName("cx:binCount")
+                                        Dim binCounts = chartExRoot.GetElementsByTagName("cx:binCount")
                                         ' Reading the first numDim child throws when the chart has
                                         ' none, failing the check.
-                                        Dim _numDimValue As String = sohenn1(0).ChildNodes(0).InnerText
+                                        Dim _numDimValue As String = numDims(0).ChildNodes(0).InnerText
 
 
-                                        For b1 = 0 To rangesheet.Item(0).ChildNodes.Count - 1
+                                        For b1 = 0 To definedNames.Item(0).ChildNodes.Count - 1
                                             ' A point is added for each _xlchart.v1.0 entry that
                                             ' refers to either accepted range.
-                                            If rangesheet.Item(0).ChildNodes(b1).Attributes("name").Value = "_xlchart.v1.0" Then
-                                                If rangesheet.Item(0).ChildNodes(b1).InnerText = "販売分析!$D$3" OrElse rangesheet.Item(0).ChildNodes(b1).InnerText = "販売分析!$D$4:$D$103" Then
+                                            If definedNames.Item(0).ChildNodes(b1).Attributes("name").Value = "_xlchart.v1.0" Then
+                                                If definedNames.Item(0).ChildNodes(b1).InnerText = "販売分析!$D$3" OrElse definedNames.Item(0).ChildNodes(b1).InnerText = "販売分析!$D$4:$D$103" Then
 
                                                     _chartlednum += 1
                                                 End If
                                             End If
                                         Next
                                         'グラフオプションの境界値の確認
-                                        If sohenn.Count <> 0 Then
+                                        If binnings.Count <> 0 Then
 
                                             ' The attributes are compared as text, so a value
                                             ' written as "5000.0" does not match.
-                                            If CType(sohenn.Item(0), System.Xml.XmlElement).GetAttribute("underflow") = "5000" AndAlso CType(sohenn.Item(0), System.Xml.XmlElement).GetAttribute("overflow") = "8000" Then
+                                            If CType(binnings.Item(0), System.Xml.XmlElement).GetAttribute("underflow") = "5000" AndAlso CType(binnings.Item(0), System.Xml.XmlElement).GetAttribute("overflow") = "8000" Then
                                                 _chartlednum = _chartlednum + 1
 
 
                                             End If
                                         End If
                                         'グラフオプションの階級数
-                                        If sohenn.Count <> 0 AndAlso sohenn3.Count <> 0 Then
+                                        If binnings.Count <> 0 AndAlso binCounts.Count <> 0 Then
 
                                             ' The bin count is compared as text and must be "6".
-                                            If CType(sohenn3.Item(0), System.Xml.XmlElement).GetAttribute("val") = "6" Then
+                                            If CType(binCounts.Item(0), System.Xml.XmlElement).GetAttribute("val") = "6" Then
                                                 _chartlednum += 1
 
                                             End If

@@ -14,29 +14,28 @@ Public Class Q4_18 : Inherits Q4Base
             _SheetNumber = findSheetNumber("新着物件")
             ' フラグ確認
             If _SheetNumber > 0 Then
-                Dim _Book404 As Microsoft.Office.Interop.Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim _Sheet404 As Microsoft.Office.Interop.Excel.Worksheet = _Excel.App.ActiveWorkbook.Sheets(_SheetNumber)
                 Dim _Column As String() = {"H", "I", "J", "K", "L", "M", "N", "O"}
-                Dim _sheetname404 As String
-                Dim daide As String
+                Dim _answerFormula As String
+                Dim cellFormula As String
 
                 '数式
-                _sheetname404 = CStr(_Sheet404.Range("I4").Formula).Replace(" ", "")
+                _answerFormula = CStr(_Sheet404.Range("I4").Formula).Replace(" ", "")
                 '正解
 
-                If _sheetname404 = "=SORTBY(新着物件,価格,-1,専有面積,-1)" OrElse _sheetname404 = "=SORTBY(B4:G58,E4:E58,-1,F4:F58,-1)" Then
+                If _answerFormula = "=SORTBY(新着物件,価格,-1,専有面積,-1)" OrElse _answerFormula = "=SORTBY(B4:G58,E4:E58,-1,F4:F58,-1)" Then
 
                     ' Scans H4:O58. I4 must repeat the accepted formula, and every other cell must
                     ' have an empty Formula.
                     For a1 = 4 To 58
                         For a2 = 0 To _Column.Length - 1
-                            daide = CStr(_Sheet404.Range(_Column(a2) & a1).Formula).Replace(" ", "")
+                            cellFormula = CStr(_Sheet404.Range(_Column(a2) & a1).Formula).Replace(" ", "")
 
 
                             If (_Column(a2) & a1).Equals("I4") Then
-                                _Result.AddResult(daide = _sheetname404)
+                                _Result.AddResult(cellFormula = _answerFormula)
                             Else
-                                _Result.AddResult(daide = "")
+                                _Result.AddResult(cellFormula = "")
                             End If
                             ' Returns at the first mismatch, so the QE02 log line is skipped on
                             ' that path.

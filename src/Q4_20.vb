@@ -20,7 +20,6 @@ Public Class Q4_20
             ' A number that is not above 0 fails the answer without opening the sheet.
             Dim iSheetNumber As Integer = findSheetNumber("住宅ローン")
             If iSheetNumber > 0 Then
-                Dim _wb As Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim _ws As Excel._Worksheet = _Excel.App.ActiveWorkbook.Sheets(iSheetNumber)
 
                 'Cセルの確認(データ)

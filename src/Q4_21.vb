@@ -30,7 +30,7 @@ Public Class Q4_21
                 _xml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(sWorkPath, "xl\workbook.xml")))
                 Dim xelRoot As Xml.XmlElement = _xml.DocumentElement
 
-                Dim xelsRoot As Xml.XmlNodeList = CType(xelRoot, Xml.XmlElement).GetElementsByTagName("calcPr")
+                Dim xelsRoot As Xml.XmlNodeList = xelRoot.GetElementsByTagName("calcPr")
                 ' If calcPr is absent, Item(0) is Nothing and this line throws, which the Catch
                 ' records as a fail. A calcPr without calcMode gives "" and also fails.
                 Dim calcMode As String = CType(xelsRoot.Item(0), Xml.XmlElement).GetAttribute("calcMode")

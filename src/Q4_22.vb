@@ -43,14 +43,14 @@ Public Class Q4_22
                 'セルの色　レッド　アクセント2　ゴールド　60%　と同色（条件1）
                 'セルの色　レッド　アクセント2　白　+　基本色60%　と同色（条件2）
                 'セルの色　青　アクセント1　ゴールド　60%　と同色（条件3）
-                result.AddResult(_fc1.Interior.Color = CLng(3243501.0))
+                result.AddResult(_fc1.Interior.Color = 3243501L)
                 ' Both Color and ColorIndex must match for each rule.
                 result.AddResult(_fc1.Interior.ColorIndex = 46.0)
 
-                result.AddResult(_fc2.Interior.Color = CLng(8696052.0))
+                result.AddResult(_fc2.Interior.Color = 8696052L)
                 result.AddResult(_fc2.Interior.ColorIndex = 40.0)
 
-                result.AddResult(_fc3.Interior.Color = CLng(14083324.0))
+                result.AddResult(_fc3.Interior.Color = 14083324L)
                 result.AddResult(_fc3.Interior.ColorIndex = 19.0)
 
                 'すべてのセルに書式指定する
@@ -93,10 +93,10 @@ Public Class Q4_22
                 If IO.Directory.Exists(sWorkPath) = True Then
                     ' The part file is picked by the sheet's position, e.g. position 2 reads
                     ' xl\worksheets\sheet2.xml.
-                    _xml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(sWorkPath, "xl\worksheets\sheet" & CInt(iSheetNumber).ToString & ".xml")))
+                    _xml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(sWorkPath, "xl\worksheets\sheet" & iSheetNumber.ToString & ".xml")))
 
                     Dim xelRoot As Xml.XmlElement = _xml.DocumentElement
-                    Dim xelsRoot As Xml.XmlNodeList = CType(xelRoot, Xml.XmlElement).GetElementsByTagName("conditionalFormatting")
+                    Dim xelsRoot As Xml.XmlNodeList = xelRoot.GetElementsByTagName("conditionalFormatting")
 
                     ' Only the first conditionalFormatting element is read, and it must hold
                     ' exactly three rules.
@@ -112,7 +112,7 @@ Public Class Q4_22
 
                     For i As Integer = 0 To xelsRoot.Item(0).ChildNodes.Count - 1
                         lstPri.Add(CType(xelsRoot.Item(0).ChildNodes.Item(i).Attributes("priority").Value, Integer))
-                        lstFor.Add(CType(xelsRoot.Item(0).ChildNodes.Item(i).ChildNodes.Item(0).InnerText, String))
+                        lstFor.Add(xelsRoot.Item(0).ChildNodes.Item(i).ChildNodes.Item(0).InnerText)
                     Next
                     arrP = lstPri.ToArray
                     arrF = lstFor.ToArray

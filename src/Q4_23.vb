@@ -19,7 +19,6 @@ Public Class Q4_23
 
             Dim iSheetNumber As Integer = findSheetNumber("利用回数")
             If iSheetNumber > 0 Then
-                Dim _wb As Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim _ws As Excel._Worksheet = _Excel.App.ActiveWorkbook.Sheets(iSheetNumber)
 
                 'Cセルの確認(データ)
