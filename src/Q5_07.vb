@@ -30,7 +30,6 @@ Public Class Q5_07
                             catResult = False
                             Dim chartObj As Excel.ChartObject = sheet.ChartObjects(chartNo)
                             chart = chartObj.Chart
-                            Dim sc As Excel.SeriesCollection = chart.SeriesCollection
                             Dim xmlDoc As New System.Xml.XmlDocument
                             Dim xmlDoc2 As New System.Xml.XmlDocument
                             Dim nameTable As Xml.XmlNameTable = xmlDoc.NameTable
@@ -51,9 +50,7 @@ Public Class Q5_07
                                 ' chartNo counts only chart shapes, so the n-th chart on the sheet
                                 ' is read from xl\charts\chartN.xml.
                                 xmlDoc2.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(unzipPath, "xl\charts\chart" & chartNo & ".xml")))
-                                Dim root As System.Xml.XmlElement = xmlDoc.DocumentElement
                                 Dim root2 As System.Xml.XmlElement = xmlDoc2.DocumentElement
-                                Dim elmDefinedNames As System.Xml.XmlNodeList = root.GetElementsByTagName("definedNames")
                                 Dim elmS As System.Xml.XmlNodeList      '** シリーズ　名前・項目
                                 ' The first c:tx is the first series' name. Its InnerText joins
                                 ' the reference 種類別!$B$3 with the cached name 集計.

@@ -12,7 +12,6 @@ Public Class Q5_08
             Dim idxSheet = Me.findSheetNumber("計画")
             If idxSheet > 0 Then
                 '** Sheetあり
-                Dim wb As Excel.Workbook = Me._Excel.App.ActiveWorkbook
                 Dim ws As Excel.Worksheet = Me._Excel.App.ActiveWorkbook.Sheets(idxSheet)
                 Dim val As Integer = 22000
                 ' The expected values start at 22000 in C4, and each is 1.2 times the one before:
@@ -23,8 +22,8 @@ Public Class Q5_08
                     result.AddResult(CInt(ws.Range("C" & i).Formula) = val)
                     val = val * 1.2
                 Next
-                ' C8 must be empty with no bottom border. -4142 is xlLineStyleNone.
-                result.AddResult(CStr(ws.Range("C8").Value) = "" AndAlso CInt(ws.Range("C8").Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle) = -4142)
+                ' C8 must be empty with no bottom border.
+                result.AddResult(CStr(ws.Range("C8").Value) = "" AndAlso CInt(ws.Range("C8").Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle) = Excel.XlLineStyle.xlLineStyleNone)
             Else
                 result.AddResult(False)
             End If

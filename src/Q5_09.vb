@@ -46,7 +46,6 @@ Public Class Q5_09
     Public Overrides Sub AfterProject(isTask As Boolean)
         MyBase.AfterProject(isTask)
 
-        Dim initPath = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
         Dim backupPath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
         Dim timeFileName As String = "regiq5-3-1.txt"
         Dim val As String = ""
@@ -85,7 +84,6 @@ Public Class Q5_09
     ''' Deleting the backup makes the next session during an exam start from 10 minutes.
     ''' </summary>
     Public Overrides Sub AfterClose()
-        Dim initPath = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
         Dim backupPath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
         Dim fileName As String = "regiq5-3-1.txt"
         If IO.File.Exists(Path.Combine(backupPath, fileName)) Then
@@ -108,7 +106,6 @@ Public Class Q5_09
             ' During the exam the current interval is also saved, so BeforeProject restores the
             ' candidate's value when the task is reopened.
             If frm.ExamEnd = False Then
-                Dim initPath = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
                 Dim backupPath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
 
                 If IO.Directory.Exists(backupPath) = False Then

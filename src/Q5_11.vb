@@ -50,7 +50,7 @@ Public Class Q5_11
                     Dim treated As String() = Split(sheet.Range("K" & i).Formula.Replace(" ", ""), ",")
 
                     If clsOfficeQuest.BeginWith(sheet.Range("K" & i).Formula, "=HLOOKUP(") Then
-                        res.AddResult(lookValueA1.Contains((treated(0).Replace("=HLOOKUP(", ""))))
+                        res.AddResult(lookValueA1.Contains(treated(0).Replace("=HLOOKUP(", "")))
                         res.AddResult(tableArrayA1.Contains(treated(1)))
                         ' The row index is 2, and ")" is allowed when it is the last argument.
                         res.AddResult(treated(2) = "2" OrElse treated(2) = "2)")

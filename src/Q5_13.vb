@@ -15,10 +15,10 @@ Public Class Q5_13
             logger.Info("QE01")
             ' A value of 0 or less means the sheet was not found, and the task is marked with a
             ' single False.
-            Dim ws As Integer = findSheetNumber("回答集計")
-            If ws > 0 Then
+            Dim sheetNo As Integer = findSheetNumber("回答集計")
+            If sheetNo > 0 Then
                 ' Only the first pivot table on the sheet is examined.
-                Dim table As PivotTable = CType(_Excel.App.ActiveWorkbook.Sheets(ws), _Worksheet).PivotTables(1)
+                Dim table As PivotTable = CType(_Excel.App.ActiveWorkbook.Sheets(sheetNo), _Worksheet).PivotTables(1)
                 Dim noField As PivotField = CType(table.PivotFields("回答No."), PivotField)
                 Dim kubunField As PivotField = CType(table.PivotFields("区分"), PivotField)
                 Dim nenreiField As PivotField = CType(table.PivotFields("年齢"), PivotField)

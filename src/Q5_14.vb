@@ -53,7 +53,6 @@ Public Class Q5_14
                     ' fails.
                     strBookDir = IO.Path.Combine(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName), "__" & xlBook.Name)
 
-                    Dim linkStrs As New List(Of String)
                     If IO.Directory.Exists(strBookDir) Then
 
                         xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(strBookDir, "xl\workbook.xml")))
@@ -62,19 +61,17 @@ Public Class Q5_14
                         xmlChartDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(strBookDir, "xl\charts\chart1.xml")))
 
                         ' 読み込んだXMLのルート要素を取得
-                        Dim rootNode As XmlElement = xmlDoc.DocumentElement
                         Dim rootchartNode As XmlElement = xmlChartDoc.DocumentElement
-                        Dim definedNameElem As XmlNodeList = rootNode.GetElementsByTagName("definedNames")
                         Dim pivotSourceList As XmlNodeList = rootchartNode.GetElementsByTagName("c:pivotSource")
 
                         ' Item(0) is Nothing when chart1.xml has no c:pivotSource. The loop then
                         ' throws and False is recorded.
-                        For Each defNamElm As XmlNode In pivotSourceList.Item(0)
+                        For Each pivotSourceChild As XmlNode In pivotSourceList.Item(0)
 
                             ' Both file names are accepted because the reference embeds the
                             ' workbook name. The table name must be ピボットテーブル2.
-                            If defNamElm.InnerXml = "[mogi5-project3.xlsx]満足度集計!ピボットテーブル2" _
-                                OrElse defNamElm.InnerXml = "[mogi5-14.xlsx]満足度集計!ピボットテーブル2" Then
+                            If pivotSourceChild.InnerXml = "[mogi5-project3.xlsx]満足度集計!ピボットテーブル2" _
+                                OrElse pivotSourceChild.InnerXml = "[mogi5-14.xlsx]満足度集計!ピボットテーブル2" Then
                                 linkNameCount += 1
                             End If
                         Next

@@ -58,7 +58,6 @@ Public Class Q5_15
     Public Overrides Sub AfterProject(isTask As Boolean)
         If Not isTask Then
             Try
-                Dim folderXlsx As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
                 Dim backupPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
 
                 'シーケンスファイル名
@@ -100,7 +99,6 @@ Public Class Q5_15
     Public Overrides Sub AfterClose()
         If velrovikExam.ReviewMode = velrovikExam.ReviewModes.Practice OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project Then
 
-            Dim folderXlsx As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
             Dim backupPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
             'バックアップシーケンスファイル名
             Dim backupSeqFileName As String = "regiq5-4-3.txt"
@@ -156,10 +154,10 @@ Public Class Q5_15
                 Next
 
                 If shSheet.Shapes.Count > 0 AndAlso chartExCount > 0 Then
-                    For img As Object = 1 To shSheet.ChartObjects().Count Step 1
+                    For chartObjNo As Object = 1 To shSheet.ChartObjects().Count Step 1
                         If IO.Directory.Exists(strBookDir) Then
                             For c As Integer = 1 To chartExCount Step 1
-                                oChart = CType(shSheet.ChartObjects(img), ChartObject).Chart
+                                oChart = CType(shSheet.ChartObjects(chartObjNo), ChartObject).Chart
                                 ' A chart of any other type leaves the inner loop, and the next
                                 ' chart object is tried.
                                 If oChart.ChartType <> &H79 Then
@@ -176,21 +174,21 @@ Public Class Q5_15
                                 Dim rootNode As XmlElement = xmlDoc.DocumentElement
                                 Dim rootchartNode As XmlElement = xmlChartDoc.DocumentElement
                                 Dim definedNameElem As XmlNodeList = rootNode.GetElementsByTagName("definedNames")
-                                Dim gsfNumDimlList As XmlNodeList = rootchartNode.GetElementsByTagName("cx:numDim")
-                                Dim gsfNumDimtrDimList As XmlNodeList = rootchartNode.GetElementsByTagName("cx:strDim")
+                                Dim numDimList As XmlNodeList = rootchartNode.GetElementsByTagName("cx:numDim")
+                                Dim strDimList As XmlNodeList = rootchartNode.GetElementsByTagName("cx:strDim")
 
                                 ' The text of the first child of the first cx:numDim and cx:strDim
                                 ' must appear inside a defined name. That name's range must be
                                 ' D4:D93 for numbers and C4:C93 for categories.
-                                Dim gsfNumDimValue As String = gsfNumDimlList.Item(0).ChildNodes(0).InnerText
-                                Dim gsfNumDimtrDimValue As String = gsfNumDimtrDimList.Item(0).ChildNodes(0).InnerText
+                                Dim numDimValue As String = numDimList.Item(0).ChildNodes(0).InnerText
+                                Dim strDimValue As String = strDimList.Item(0).ChildNodes(0).InnerText
 
                                 For i As Integer = 0 To definedNameElem.Item(0).ChildNodes.Count - 1
-                                    If definedNameElem.Item(0).ChildNodes(i).Attributes("name").Value.Contains(gsfNumDimValue) _
+                                    If definedNameElem.Item(0).ChildNodes(i).Attributes("name").Value.Contains(numDimValue) _
                                         AndAlso definedNameElem.Item(0).ChildNodes(i).InnerText = "納品検査!$D$4:$D$93" _
                                         Then
                                         LinkMatch += 1
-                                    ElseIf definedNameElem.Item(0).ChildNodes(i).Attributes("name").Value.Contains(gsfNumDimtrDimValue) _
+                                    ElseIf definedNameElem.Item(0).ChildNodes(i).Attributes("name").Value.Contains(strDimValue) _
                                         AndAlso definedNameElem.Item(0).ChildNodes(i).InnerText = "納品検査!$C$4:$C$93" Then
                                         LinkMatch += 1
                                     End If

@@ -25,21 +25,21 @@ Public Class Q5_17
 CMN_CATCH_SUBSUB:
                 '****************************************************************************
 
-                Dim backupfile As String = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
+                Dim studyFolder As String = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
                 Dim backupFolder As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
                 Dim filename As String = "regiq5-4-3.txt"
-                Dim backupparth As String = ""
+                Dim savedFile As String = ""
                 ' During the exam the file is kept in the history backup folder, which is created
                 ' here; after the exam it is read from the study folder instead.
                 If Not velrovikExam.ExamEnd Then
                     Directory.CreateDirectory(backupFolder)
-                    backupparth = Path.Combine(backupFolder, filename)
+                    savedFile = Path.Combine(backupFolder, filename)
                 Else
-                    backupparth = Path.Combine(backupfile, filename)
+                    savedFile = Path.Combine(studyFolder, filename)
                 End If
 
-                If File.Exists(backupparth) Then
-                    Dim sr As StreamReader = New StreamReader(backupparth, System.Text.Encoding.GetEncoding("shift_jis"))
+                If File.Exists(savedFile) Then
+                    Dim sr As StreamReader = New StreamReader(savedFile, System.Text.Encoding.GetEncoding("shift_jis"))
                     Dim chk = sr.ReadToEnd
                     sr.Close()
                     ' The file holds the text written by sw.Write(CBool(...)), "True" or "False",
@@ -72,10 +72,8 @@ CMN_CATCH_SUBSUB:
 CMN_CATCH_SUBSUB:
                 '****************************************************************************
 
-                Dim backupfile As String = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
                 Dim backupFolder As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
                 Dim filename As String = "regiq5-4-3.txt"
-                Dim backupparth As String = ""
                 If Not velrovikExam.ExamEnd Then
                     Dim chk As Object = _Excel.App.ErrorCheckingOptions.InconsistentFormula
                     ' When the option reads Nothing nothing is written, so a previously saved
@@ -115,7 +113,6 @@ CMN_CATCH_SUB:
 
             '****************************************************************************
 
-            Dim backupfile As String = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
             Dim backupFolder As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
             Dim filename As String = "regiq5-4-3.txt"
             If File.Exists(Path.Combine(backupFolder, filename)) Then
@@ -142,7 +139,6 @@ CMN_CATCH_SUB:
             If intIdx > 0 Then
 
 
-                Dim wb = _Excel.App.ActiveWorkbook
                 Dim wssum As Excel.Worksheet = _Excel.App.ActiveWorkbook.Sheets(intIdx)
 
                 ' Each of rows 4 to 27 must multiply C by D of its own row, for example row 4

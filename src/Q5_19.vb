@@ -25,7 +25,7 @@ Public Class Q5_19
         Dim OriginalIdx As Integer
         Dim mr As New clsResult()
         Dim bFlg As Boolean = True
-        Dim FileNames As String = ""
+        Dim bookDir As String = ""
         Dim DispAlert As Boolean = True
 
         logger.Info("QE01")
@@ -48,7 +48,6 @@ Public Class Q5_19
                 wssum.Activate()
 
                 Dim xmlDoc As XmlDocument = New XmlDocument
-                Dim xmlDoc2 As XmlDocument = New XmlDocument
 
                 Dim xNameTable As XmlNameTable = xmlDoc.NameTable
                 Dim xns As XmlNamespaceManager = New XmlNamespaceManager(xNameTable)
@@ -56,26 +55,26 @@ Public Class Q5_19
                 xns.AddNamespace("xl", "http://schemas.openxmlformats.org/spreadsheetml/2006/main")
 
 
-                FileNames = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName, "__" & wb.Name)
+                bookDir = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName, "__" & wb.Name)
                 'xmlファイル読み込み
-                xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(FileNames, "xl\worksheets\sheet" & intIdx & ".xml")))
+                xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(bookDir, "xl\worksheets\sheet" & intIdx & ".xml")))
                 Dim par As XmlElement = xmlDoc.DocumentElement
-                Dim ret1 As XmlNodeList = par.GetElementsByTagName("sheetProtection")
-                Dim ret2 As XmlNodeList = par.GetElementsByTagName("protectedRanges")
-                Dim ret3 As XmlNodeList = par.GetElementsByTagName("sheetView")
-                If ret1 Is Nothing AndAlso ret3 Is Nothing Then
+                Dim sheetProtectionNodes As XmlNodeList = par.GetElementsByTagName("sheetProtection")
+                Dim protectedRangesNodes As XmlNodeList = par.GetElementsByTagName("protectedRanges")
+                Dim sheetViewNodes As XmlNodeList = par.GetElementsByTagName("sheetView")
+                If sheetProtectionNodes Is Nothing AndAlso sheetViewNodes Is Nothing Then
                     bFlg = False
                 Else
                     ' Exactly one editable range is expected: named データ範囲, covering C4:N8, and
                     ' carrying algorithmName, which marks a range with a password.
-                    mr.AddResult(ret2.Item(0).ChildNodes(0).Attributes("name").Value =
+                    mr.AddResult(protectedRangesNodes.Item(0).ChildNodes(0).Attributes("name").Value =
                             "データ範囲")
-                    mr.AddResult(ret2.Item(0).ChildNodes(0).Attributes("sqref").Value =
+                    mr.AddResult(protectedRangesNodes.Item(0).ChildNodes(0).Attributes("sqref").Value =
                             "C4:N8")
-                    mr.AddResult(Not IsNothing(ret2.Item(0).ChildNodes(0).Attributes("algorithmName")))
-                    mr.AddResult(ret2.Item(0).ChildNodes.Count = 1)
+                    mr.AddResult(Not IsNothing(protectedRangesNodes.Item(0).ChildNodes(0).Attributes("algorithmName")))
+                    mr.AddResult(protectedRangesNodes.Item(0).ChildNodes.Count = 1)
                     ' A sheet password shows up as hashValue and saltValue on sheetProtection.
-                    If ret1.Item(0).Attributes("hashValue").Value Is Nothing AndAlso ret1.Item(0).Attributes("saltValue").Value Is Nothing Then
+                    If sheetProtectionNodes.Item(0).Attributes("hashValue").Value Is Nothing AndAlso sheetProtectionNodes.Item(0).Attributes("saltValue").Value Is Nothing Then
                         bFlg = False
                     End If
                     mr.AddResult(bFlg)

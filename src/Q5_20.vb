@@ -34,7 +34,6 @@ Public Class Q5_20
                 ' sheet is still checked.
                 folder = IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), _StudyDocumentsFolderName, _StudyFolderName, "__" & xlBook.Name)
 
-                Dim Params As New List(Of String)
                 If IO.Directory.Exists(folder) Then
                     ' The part file is picked by the sheet's position number, so sheetN.xml must
                     ' match the Nth sheet.

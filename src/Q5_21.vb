@@ -7,7 +7,7 @@ Public Class Q5_21
     Protected Overrides Function Mark() As Boolean
         Dim ret As New clsResult()
         Dim xlBook As Excel.Workbook
-        Dim xlSheet, xlInfoSheet As Excel._Worksheet
+        Dim xlSheet As Excel._Worksheet
         Dim folder As String = ""
 
         Try

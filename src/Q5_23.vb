@@ -33,15 +33,15 @@ Public Class Q5_23
                     ' The cache definition part is found by the pivot's CacheIndex, which must
                     ' match the file number in the unpacked copy.
                     oDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(folder, "xl\pivotCache\pivotCacheDefinition" & xlPivot.CacheIndex & ".xml")))
-                    Dim oACGroup As System.Xml.XmlNodeList = oDoc.DocumentElement.GetElementsByTagName("rangePr")
+                    Dim rangePrList As System.Xml.XmlNodeList = oDoc.DocumentElement.GetElementsByTagName("rangePr")
                     ' Exactly one grouped field is allowed. With no grouping, or with several, the
                     ' task fails, and the jump skips straight to the closing log line.
-                    If Not oACGroup.Count = 1 Then
+                    If Not rangePrList.Count = 1 Then
                         ret.AddResult(False)
                         GoTo BAIL
                     End If
                     ' Grouping must be by quarters only. Any other groupBy value fails.
-                    ret.AddResult(oACGroup.Item(0).Attributes("groupBy").Value = "quarters")
+                    ret.AddResult(rangePrList.Item(0).Attributes("groupBy").Value = "quarters")
                 Else
                     ret.AddResult(False)
                 End If
