@@ -26,7 +26,7 @@ Public Class Q1_01
         Dim studyDocumentsPath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName)
         Dim studyPath As String = Path.Combine(studyDocumentsPath, clsMos._StudyFolderName)
 
-        Dim backupDirectory As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupDirectory As String = Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim examForm = My.Forms.velrovikExam
 
         ' AccessVBOM is forced to 1 on every setup.
@@ -68,9 +68,9 @@ Public Class Q1_01
 
         Dim studyDocumentsPath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName)
 
-        Dim backupDirectory As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupDirectory As String = Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim vbaWarningFileName As String = "regiq1-1-1.txt"
-        Dim userSettingFilePath As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "userSettings.xml")
+        Dim userSettingFilePath As String = Path.Combine(clsMosBase.GetHistoryFolderPath(), "userSettings.xml")
         Dim vbaWarningRead As String = ""
 
         Dim examForm = My.Forms.velrovikExam
@@ -116,7 +116,7 @@ Public Class Q1_01
     Public Overrides Sub AfterClose()
         MyBase.AfterClose()
 
-        Dim backupDirectory As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupDirectory As String = Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim vbaWarningFileName As String = "regiq1-1-1.txt"
 
         ' With the backup file gone, the next BeforeProject during the exam starts from 2 instead
@@ -151,7 +151,7 @@ Public Class Q1_01
             result.AddResult(CInt(vbaWarningRegEdit) = 3)
             'BUG_EX365-197　ここまで
 
-            Dim backupDirectory = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim backupDirectory = Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
 
             '一時バックアップファイル書き込み
             If My.Forms.velrovikExam.ExamEnd = False AndAlso Not IsNothing(vbaWarningRegEdit) Then

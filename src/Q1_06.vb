@@ -26,7 +26,7 @@ Public Class Q1_06
                                               clsMos._StudyFolderName)
                 ' While the exam runs, the value comes from the backup folder. After the exam
                 ' ends, it is read from the study folder instead.
-                Dim historyFolderName = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+                Dim historyFolderName = Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
                 Dim fileName = "regiq1-2-3.txt"
                 With MOS365.velrovikExam
                     Dim filePath = ""
@@ -65,7 +65,7 @@ Public Class Q1_06
                 Dim userFolderName = Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory),
                                               clsMos._StudyDocumentsFolderName,
                                               clsMos._StudyFolderName)
-                Dim historyFolderName = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+                Dim historyFolderName = Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
                 Dim fileName = "regiq1-2-3.txt"
                 With MOS365.velrovikExam
                     If (.ExamEnd = False) Then
@@ -100,7 +100,7 @@ Public Class Q1_06
             Dim userFolderName = Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory),
                                               clsMos._StudyDocumentsFolderName,
                                               clsMos._StudyFolderName)
-            Dim historyFolderName = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+            Dim historyFolderName = Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
             Dim fileName = "regiq1-2-3.txt"
             If File.Exists(Path.Combine(historyFolderName, fileName)) Then
                 File.Delete(Path.Combine(historyFolderName, fileName))

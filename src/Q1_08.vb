@@ -21,7 +21,7 @@ Public Class Q1_08
                 Dim userFolderName = Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory),
                                               clsMos._StudyDocumentsFolderName,
                                               clsMos._StudyFolderName)
-                Dim historyFolderName = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+                Dim historyFolderName = Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
                 Dim fileName = "regiq1-2-3.txt"
                 With MOS365.velrovikExam
                     Dim filePath = ""
@@ -58,7 +58,7 @@ Public Class Q1_08
                 Dim userFolderName = Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory),
                                               clsMos._StudyDocumentsFolderName,
                                               clsMos._StudyFolderName)
-                Dim historyFolderName = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+                Dim historyFolderName = Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
                 Dim fileName = "regiq1-2-3.txt"
 
                 With MOS365.velrovikExam
@@ -93,7 +93,7 @@ Public Class Q1_08
         Dim userFolderName = Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory),
                                               clsMos._StudyDocumentsFolderName,
                                               clsMos._StudyFolderName)
-        Dim historyFolderName = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+        Dim historyFolderName = Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
         Dim fileName = "regiq1-2-3.txt"
 
         If File.Exists(Path.Combine(historyFolderName, fileName)) Then

@@ -13,7 +13,7 @@ Public Class Q1_20 : Inherits Q1Base
         '自動保存の時間をAPIは15に設定できるが(すぐに試験スタートする場合本来は1分が正しい)
         '本番の自動バックアップは5分なのでこれで試験することにする
         Dim studyFolderPath As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-        Dim backupFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+        Dim backupFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
         Dim exam As velrovikExam = velrovikExam
         Dim fileName As String = "regiq1-5-1.txt"
         Dim path As String = ""
@@ -47,10 +47,10 @@ Public Class Q1_20 : Inherits Q1Base
     ''' </summary>
     Public Overrides Sub AfterProject(isTask As Boolean)
         MyBase.AfterProject(isTask)
-        Dim backupFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+        Dim backupFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
         Dim fileName As String = "regiq1-5-1.txt"
         Dim str As String = ""
-        Dim userSettingsPath As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "userSettings.xml")
+        Dim userSettingsPath As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "userSettings.xml")
         Dim exam As velrovikExam = velrovikExam
         Dim num = _Excel.App.AutoRecover.Time
         ' Before the exam ends, a missing user setting falls back to 10. After it ends, the
@@ -99,7 +99,7 @@ Public Class Q1_20 : Inherits Q1Base
         'またExcelClosedメソッド内で実行しているのでこれが最後とは限らないし
 
         '後始末
-        Dim backupFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+        Dim backupFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
         Dim fileName As String = "regiq1-5-1.txt"
         If System.IO.File.Exists(System.IO.Path.Combine(backupFolder, fileName)) Then
             Call System.IO.File.Delete(System.IO.Path.Combine(backupFolder, fileName))
@@ -126,7 +126,7 @@ Public Class Q1_20 : Inherits Q1Base
             ' Grading also snapshots the interval, so the backup file reflects the value that was
             ' graded.
             If Not exam.ExamEnd Then
-                Dim backupFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+                Dim backupFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
 
                 'フォルダがなかったら作成
                 If Not System.IO.Directory.Exists(backupFolder) Then

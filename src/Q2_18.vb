@@ -20,7 +20,7 @@ Public Class Q2_18
            System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory),
            clsMos._StudyDocumentsFolderName,
            clsMos._StudyFolderName)
-            Dim historypath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim historypath = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
             Dim exam = velrovikExam
             Dim filepath = "regiq2-4-1.txt"
             Dim fullpath As String = ""
@@ -53,7 +53,7 @@ Public Class Q2_18
     ''' </summary>
     Public Overrides Sub AfterProject(isTask As Boolean)
         Try
-            Dim historypath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim historypath = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
             Dim exam = velrovikExam
             Dim filepath = "regiq2-4-1.txt"
             If exam.ExamEnd = False Then 'History Folder
@@ -83,7 +83,7 @@ Public Class Q2_18
     ''' Removes the saved state so that the next session starts from the default.
     ''' </summary>
     Public Overrides Sub AfterClose()
-        Dim historypath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim historypath = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim filepath = "regiq2-4-1.txt"
 
         If IO.File.Exists(Path.Combine(historypath, filepath)) Then
@@ -104,7 +104,7 @@ Public Class Q2_18
             ' The task is to turn the check off. CInt(False) is 0 and CInt(True) is -1.
             result.AddResult(CInt(NumberAsText) = 0)
 
-            Dim historypath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim historypath = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
             Dim exam = velrovikExam
             If IO.Directory.Exists(historypath) = False Then
                 IO.Directory.CreateDirectory(historypath)

@@ -13,7 +13,7 @@ Public Class Q3_20
         MyBase.BeforeProject(isTask)
 
         Dim examEndFolder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim frmExam As velrovikExam = velrovikExam
 
         clsCommon.SetRegValue(clsMos.OfficeSecurityKey, "AccessVBOM", 1, RegistryValueKind.DWord)
@@ -48,9 +48,9 @@ Public Class Q3_20
     Public Overrides Sub AfterProject(isTask As Boolean)
         MyBase.AfterProject(isTask)
 
-        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim txtFileName As String = "regiq3-5-1.txt"
-        Dim userSettingsPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "userSettings.xml")
+        Dim userSettingsPath As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "userSettings.xml")
         Dim VBAWarningsValue As String = ""
 
         Dim frmExam As velrovikExam = velrovikExam
@@ -102,7 +102,7 @@ Public Class Q3_20
     Public Overrides Sub AfterClose()
         MyBase.AfterClose()
 
-        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim txtFileName As String = "regiq3-5-1.txt"
 
         If IO.File.Exists(IO.Path.Combine(backupFolder, txtFileName)) Then
@@ -121,7 +121,7 @@ Public Class Q3_20
             ' instead of throwing.
             result.AddResult(CInt(VBAWarningsValue) = 4)
 
-            Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
 
             ' Mark also saves the current value, the same way AfterProject does, so the backup
             ' matches what was graded.

@@ -16,7 +16,7 @@ Public Class Q5_09
         wb.EnableConnections()
 
         Dim initPath = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-        Dim backupPath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupPath = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim frm = velrovikExam
         ' The same file name is used by AfterProject, AfterClose and Mark. All of them read and
         ' write it as Shift_JIS text.
@@ -46,10 +46,10 @@ Public Class Q5_09
     Public Overrides Sub AfterProject(isTask As Boolean)
         MyBase.AfterProject(isTask)
 
-        Dim backupPath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupPath = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim timeFileName As String = "regiq5-3-1.txt"
         Dim val As String = ""
-        Dim userSetPath As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "userSettings.xml")
+        Dim userSetPath As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "userSettings.xml")
         Dim frm = velrovikExam
         Dim timeVal As Integer = Me._Excel.App.AutoRecover.Time
         If frm.ExamEnd = False Then
@@ -84,7 +84,7 @@ Public Class Q5_09
     ''' Deleting the backup makes the next session during an exam start from 10 minutes.
     ''' </summary>
     Public Overrides Sub AfterClose()
-        Dim backupPath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupPath = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim fileName As String = "regiq5-3-1.txt"
         If IO.File.Exists(Path.Combine(backupPath, fileName)) Then
             Call IO.File.Delete(Path.Combine(backupPath, fileName))
@@ -106,7 +106,7 @@ Public Class Q5_09
             ' During the exam the current interval is also saved, so BeforeProject restores the
             ' candidate's value when the task is reopened.
             If frm.ExamEnd = False Then
-                Dim backupPath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+                Dim backupPath = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
 
                 If IO.Directory.Exists(backupPath) = False Then
                     Call IO.Directory.CreateDirectory(backupPath)

@@ -16,7 +16,7 @@ Public Class Q5_15
 
             Try
                 Dim folderXlsx As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-                Dim backupPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+                Dim backupPath As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
 
                 'シーケンスファイル名
                 Dim seqFileName As String = "regiq5-4-3.txt"
@@ -58,7 +58,7 @@ Public Class Q5_15
     Public Overrides Sub AfterProject(isTask As Boolean)
         If Not isTask Then
             Try
-                Dim backupPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+                Dim backupPath As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
 
                 'シーケンスファイル名
                 Dim seqFileName As String = "regiq5-4-3.txt"
@@ -99,7 +99,7 @@ Public Class Q5_15
     Public Overrides Sub AfterClose()
         If velrovikExam.ReviewMode = velrovikExam.ReviewModes.Practice OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project Then
 
-            Dim backupPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+            Dim backupPath As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
             'バックアップシーケンスファイル名
             Dim backupSeqFileName As String = "regiq5-4-3.txt"
             If IO.File.Exists(IO.Path.Combine(backupPath, backupSeqFileName)) Then

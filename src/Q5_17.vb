@@ -26,7 +26,7 @@ CMN_CATCH_SUBSUB:
                 '****************************************************************************
 
                 Dim studyFolder As String = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-                Dim backupFolder As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+                Dim backupFolder As String = Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
                 Dim filename As String = "regiq5-4-3.txt"
                 Dim savedFile As String = ""
                 ' During the exam the file is kept in the history backup folder, which is created
@@ -72,7 +72,7 @@ CMN_CATCH_SUBSUB:
 CMN_CATCH_SUBSUB:
                 '****************************************************************************
 
-                Dim backupFolder As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+                Dim backupFolder As String = Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
                 Dim filename As String = "regiq5-4-3.txt"
                 If Not velrovikExam.ExamEnd Then
                     Dim chk As Object = _Excel.App.ErrorCheckingOptions.InconsistentFormula
@@ -113,7 +113,7 @@ CMN_CATCH_SUB:
 
             '****************************************************************************
 
-            Dim backupFolder As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+            Dim backupFolder As String = Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
             Dim filename As String = "regiq5-4-3.txt"
             If File.Exists(Path.Combine(backupFolder, filename)) Then
                 File.Delete(Path.Combine(backupFolder, filename))

@@ -16,7 +16,7 @@ Public Class clsBackup
     ''' Shared and computed once at type load, so the backup path stays fixed for the life of
     ''' the process.
     ''' </summary>
-    Shared _FilePath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup.xml")
+    Shared _FilePath As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup.xml")
 
     Sub New()
         'バックアップファイル

@@ -54,8 +54,8 @@ Public MustInherit Class clsExcelQuest
     ''' The file shared with MacroRegValues, holding the saved autocomplete and macro security
     ''' values.
     ''' </summary>
-    Private Shared _FilePath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "userSettings.xml")
-    Private Shared _ErrorCheckFilePath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "errorCheck.xml")
+    Private Shared _FilePath As String = Path.Combine(clsMosBase.GetHistoryFolderPath, "userSettings.xml")
+    Private Shared _ErrorCheckFilePath As String = Path.Combine(clsMosBase.GetHistoryFolderPath, "errorCheck.xml")
 #End Region
 
 #Region "メンバープロパティ(オーバーライド可)"
@@ -969,7 +969,7 @@ Public MustInherit Class clsExcelQuest
         ''' WOBでレジストリをエスケープしたかどうかのフラグを保存するファイル名
         ''' </summary>
         ''' <remarks></remarks>
-        Private Shared _FilePath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "userSettings.xml")
+        Private Shared _FilePath As String = Path.Combine(clsMosBase.GetHistoryFolderPath, "userSettings.xml")
         ''' <summary>
         ''' Accessに対してプログラムからのアクセスを信頼する場合1
         ''' </summary>

@@ -49,7 +49,7 @@ Public MustInherit Class clsMosBase
     ''' 「最近使った文書」の保存フォルダ
     ''' </summary>
     ''' <returns></returns>
-    Public Shared Function GetHistoyFolderPath() As String
+    Public Shared Function GetHistoryFolderPath() As String
         ' 戻り値宣言
         Dim folderPath As String
         ' 初期処理
@@ -185,7 +185,7 @@ Public MustInherit Class clsMosBase
         Dim folderPath As String
         ' 初期処理
         ' ＜処理①＞ Examファイル名設定
-        folderPath = IO.Path.Combine(GetHistoyFolderPath(), "temp")
+        folderPath = IO.Path.Combine(GetHistoryFolderPath(), "temp")
         ' Example: examNo 2 and questNo 7 give the history folder plus "\temp\2-07". Only the
         ' history folder is created here, not temp or its subfolder.
         folderPath = IO.Path.Combine(folderPath, String.Format("{0}-{1:D2}", examNo, questNo))

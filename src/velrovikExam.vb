@@ -52,8 +52,8 @@ Public Class velrovikExam
     Private _Timer As clsExamTimer
     Private _StudyFolder As New clsMosBase.clsStudyFolder
     Private _MacroRegValues As New clsExcelQuest.MacroRegValues
-    Private Shared ReadOnly _UserSettingsPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "userSettings.xml")
-    Private Shared ReadOnly _BackupFolder As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+    Private Shared ReadOnly _UserSettingsPath As String = Path.Combine(clsMosBase.GetHistoryFolderPath(), "userSettings.xml")
+    Private Shared ReadOnly _BackupFolder As String = Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
 
 #Region "試験の開始と終了"
     ''' <summary>

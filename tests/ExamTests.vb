@@ -107,7 +107,7 @@ Public Class ExamTests
 
     <Fact>
     Public Sub DamagedBackupReadsAsNoExam()
-        Dim path = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup.xml")
+        Dim path = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup.xml")
         Try
             IO.File.WriteAllText(path, "<root><exam examNo=""2""")
             Assert.True(clsBackup.IsExist())
