@@ -64,7 +64,7 @@ Public Class clsExam
     End Function
 
     ''' <summary>
-    ''' ランダム試験を作成する: clsMos._RamdomQuestPatterns のパターンで全試験のプロジェクトから選ぶ。
+    ''' ランダム試験を作成する: clsMos._RandomQuestPatterns のパターンで全試験のプロジェクトから選ぶ。
     ''' 同時に選べないプロジェクト、必ず選ぶプロジェクト、出題範囲ごとの最低問題数を守る
     ''' </summary>
     Public Function SetRandomExam() As Boolean
@@ -77,7 +77,7 @@ Public Class clsExam
             categories.AddRange(categoryList.Categories)
         Next
         Dim rnd As New Random
-        Dim pattern As Dictionary(Of Integer, Integer) = clsMos._RamdomQuestPatterns(rnd.Next(clsMos._RamdomQuestPatterns.Count))
+        Dim pattern As Dictionary(Of Integer, Integer) = clsMos._RandomQuestPatterns(rnd.Next(clsMos._RandomQuestPatterns.Count))
         For tryCount As Integer = 1 To 1000
             Dim selected As New List(Of clsExamQuestCategory)
             For Each questCount As KeyValuePair(Of Integer, Integer) In pattern
@@ -128,15 +128,15 @@ Public Class clsExam
     ''' </summary>
     Private Shared Function _IsAllowed(selected As List(Of clsExamQuestCategory)) As Boolean
         Dim countOf = Function(projects As List(Of Tuple(Of Integer, Integer))) selected.Where(Function(c) projects.Contains(Tuple.Create(CInt(c.ExamNo), c.No))).Count()
-        Return clsMos._RamdomBanSelectQuestPatterns.All(Function(ban) countOf(ban.Item2) <= ban.Item1) AndAlso
-            clsMos._RamdomMustSelectQuestPatterns.All(Function(must) countOf(must.Item2) >= must.Item1)
+        Return clsMos._RandomBanSelectQuestPatterns.All(Function(ban) countOf(ban.Item2) <= ban.Item1) AndAlso
+            clsMos._RandomMustSelectQuestPatterns.All(Function(must) countOf(must.Item2) >= must.Item1)
     End Function
 
     ''' <summary>
-    ''' すべての出題範囲から clsMos._RamdomMustSelectStandardPatterns 問以上出題されているか
+    ''' すべての出題範囲から clsMos._RandomMustSelectStandardPatterns 問以上出題されているか
     ''' </summary>
     Private Function _HasStandards() As Boolean
-        Return GetStandardCountList().All(Function(count) count.TotalCount >= clsMos._RamdomMustSelectStandardPatterns)
+        Return GetStandardCountList().All(Function(count) count.TotalCount >= clsMos._RandomMustSelectStandardPatterns)
     End Function
 #End Region
 

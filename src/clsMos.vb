@@ -47,13 +47,13 @@ Public Class clsMos
 	''' ランダム試験時標準モードとして常に選択される標準群インデックス（数）
 	''' (1,2,3,4)
 	''' </summary>
-	Public Shared ReadOnly _RamdomMustSelectStandardPatterns As Integer = 1 ' (1,2,3,4)
+	Public Shared ReadOnly _RandomMustSelectStandardPatterns As Integer = 1 ' (1,2,3,4)
 
        ''' <summary>
 	''' ランダムモード時の出題パターン
 	''' (Dictionary(key:大項目index, value:出題数))
 	''' </summary>
-	Public Shared ReadOnly _RamdomQuestPatterns As New List(Of Dictionary(Of Integer, Integer))() From {
+	Public Shared ReadOnly _RandomQuestPatterns As New List(Of Dictionary(Of Integer, Integer))() From {
            New Dictionary(Of Integer, Integer) From {
                {4, 2}, {5, 1}, {6, 2}
            }
@@ -63,13 +63,13 @@ Public Class clsMos
        ''' ランダムモード出題時に必ず出題される大項目のリスト
        ''' Tuple(Item1 : 出題数, Item2 : List(Of 出題される大項目))
        ''' </summary>
-       Public Shared ReadOnly _RamdomMustSelectQuestPatterns As New List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Integer))))()
+       Public Shared ReadOnly _RandomMustSelectQuestPatterns As New List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Integer))))()
 
        ''' <summary>
        ''' ランダムモード出題時に出題されることのない大項目のリスト
        ''' Tuple(Item1 : 禁止条件に使用する問題数, Item2 : List(Of 出題禁止とする大項目))
        ''' </summary>
-       Public Shared ReadOnly _RamdomBanSelectQuestPatterns As New List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Integer))))() From {
+       Public Shared ReadOnly _RandomBanSelectQuestPatterns As New List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Integer))))() From {
            Tuple.Create(1, New List(Of Tuple(Of Integer, Integer)) From {Tuple.Create(1, 1), Tuple.Create(3, 5)}),
            Tuple.Create(1, New List(Of Tuple(Of Integer, Integer)) From {Tuple.Create(1, 5), Tuple.Create(5, 3)}),
            Tuple.Create(1, New List(Of Tuple(Of Integer, Integer)) From {Tuple.Create(1, 2), Tuple.Create(2, 4), Tuple.Create(5, 4)})

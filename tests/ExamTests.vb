@@ -57,13 +57,13 @@ Public Class ExamTests
             Assert.Equal(25, exam.QuestList.Count)
             Dim projects = exam.QuestList.GroupBy(Function(quest) quest.ProjectIndex).ToList()
             Dim sizes = projects.Select(Function(project) project.Count()).OrderBy(Function(size) size).ToList()
-            Assert.Equal(clsMos._RamdomQuestPatterns(0).SelectMany(Function(pattern) Enumerable.Repeat(pattern.Key, pattern.Value)).OrderBy(Function(size) size), sizes)
+            Assert.Equal(clsMos._RandomQuestPatterns(0).SelectMany(Function(pattern) Enumerable.Repeat(pattern.Key, pattern.Value)).OrderBy(Function(size) size), sizes)
             Dim picked = projects.Select(Function(project) Tuple.Create(CInt(project.First().ExamNo), project.First().ProjectNo)).ToList()
             Assert.Equal(picked.Count, picked.Distinct().Count())
-            For Each ban In clsMos._RamdomBanSelectQuestPatterns
+            For Each ban In clsMos._RandomBanSelectQuestPatterns
                 Assert.True(picked.Where(Function(project) ban.Item2.Contains(project)).Count() <= ban.Item1)
             Next
-            Assert.All(exam.GetStandardCountList(), Sub(count) Assert.True(count.TotalCount >= clsMos._RamdomMustSelectStandardPatterns))
+            Assert.All(exam.GetStandardCountList(), Sub(count) Assert.True(count.TotalCount >= clsMos._RandomMustSelectStandardPatterns))
         Next
     End Sub
 
