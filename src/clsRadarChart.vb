@@ -12,7 +12,7 @@ Public Class clsRadarChart
     ''' <summary>
     ''' 大きいサムネイルか(True:文字と線を大きく描く)
     ''' </summary>
-    Public Property IsLergeThumbnail As Boolean = False
+    Public Property IsLargeThumbnail As Boolean = False
 
     ''' <summary>
     ''' 半径(正答率100%の位置)
@@ -39,13 +39,13 @@ Public Class clsRadarChart
         Dim bmp As New Bitmap(_Target.Width, _Target.Height)
         Dim center As New PointF(bmp.Width / 2.0F, bmp.Height / 2.0F)
         Dim count As Integer = rates.Length
-        Dim labelOffset As Single = If(IsLergeThumbnail, 20.0F, 12.0F)
+        Dim labelOffset As Single = If(IsLargeThumbnail, 20.0F, 12.0F)
 
         Using g As Graphics = Graphics.FromImage(bmp),
               gridPen As New Pen(Color.Silver, 1.0F),
-              chartPen As New Pen(Color.FromArgb(37, 94, 188), If(IsLergeThumbnail, 3.0F, 2.0F)),
+              chartPen As New Pen(Color.FromArgb(37, 94, 188), If(IsLargeThumbnail, 3.0F, 2.0F)),
               chartBrush As New SolidBrush(Color.FromArgb(96, 37, 94, 188)),
-              labelFont As New Font("メイリオ", If(IsLergeThumbnail, 14.0F, 9.0F), FontStyle.Bold),
+              labelFont As New Font("メイリオ", If(IsLargeThumbnail, 14.0F, 9.0F), FontStyle.Bold),
               labelFormat As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
 
             g.SmoothingMode = SmoothingMode.AntiAlias

@@ -46,7 +46,7 @@ Public Class velrovikPrintResult
 
         '出題範囲グラフを描画します
         Dim objClsRadarChart As New clsRadarChart(picRadar)
-        objClsRadarChart.IsLergeThumbnail = False
+        objClsRadarChart.IsLargeThumbnail = False
         objClsRadarChart.Radius = 80
         objClsRadarChart.WriteChart(parByStandardRate)
 
