@@ -15,7 +15,7 @@ Public Class Q2Base
     Dim OpenFlg As Boolean
 
     'Excelのマクロのセキュリティレベル
-    Dim macroSecurtyLevel As Integer
+    Dim macroSecurityLevel As Integer
 
     'スタートメニューフォーム
     Dim _velrovikStartMenu As velrovikStartMenu = My.Forms.velrovikStartMenu

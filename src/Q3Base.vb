@@ -9,7 +9,7 @@ Public Class Q3Base
     Private WatchWindow_Visible As Boolean
     Private OpenFlg As Boolean
     Private errorChkValue As Boolean
-    Private macroSecurtyLevel As Integer
+    Private macroSecurityLevel As Integer
     Private _velrovikStartMenu As velrovikStartMenu = velrovikStartMenu
     Private _TmpInternetExplorerTypedUrls As New clsOfficeQuest.InternetExplorerTypedURLs
     ''' <summary>

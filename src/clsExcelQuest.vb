@@ -45,7 +45,7 @@ Public MustInherit Class clsExcelQuest
     ''' <summary>
     ''' [TEST]ユーザー設定のエスケープでVBA関連の設定を対応する場合に値を設定する
     ''' </summary>
-    Private _EscapeVbaAcess As New clsCommon.EscapeRegValue
+    Private _EscapeVbaAccess As New clsCommon.EscapeRegValue
 
 #End Region
 
