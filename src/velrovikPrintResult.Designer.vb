@@ -28,7 +28,7 @@ Partial Class velrovikPrintResult
         Me.picRadar = New System.Windows.Forms.PictureBox()
         Me.chkUseAnswer = New System.Windows.Forms.CheckBox()
         Me.chkUseResult = New System.Windows.Forms.CheckBox()
-        Me.chkUseTimeCount = New System.Windows.Forms.CheckBox()
+        Me.chkNoUseTimeCount = New System.Windows.Forms.CheckBox()
         Me.lblStartDate = New System.Windows.Forms.Label()
         Me.lblExamTime = New System.Windows.Forms.Label()
         Me.lblReviewTime = New System.Windows.Forms.Label()
@@ -143,19 +143,19 @@ Partial Class velrovikPrintResult
         Me.chkUseResult.Text = "試験中に採点する"
         Me.chkUseResult.UseVisualStyleBackColor = True
         '
-        'chkUseTimeCount
+        'chkNoUseTimeCount
         '
-        Me.chkUseTimeCount.AutoCheck = False
-        Me.chkUseTimeCount.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-        Me.chkUseTimeCount.Font = New System.Drawing.Font("メイリオ", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
-        Me.chkUseTimeCount.ForeColor = System.Drawing.Color.Black
-        Me.chkUseTimeCount.Location = New System.Drawing.Point(650, 176)
-        Me.chkUseTimeCount.Name = "chkUseTimeCount"
-        Me.chkUseTimeCount.Size = New System.Drawing.Size(21, 22)
-        Me.chkUseTimeCount.TabIndex = 21
-        Me.chkUseTimeCount.TabStop = False
-        Me.chkUseTimeCount.Text = "試験時間をカウントしない"
-        Me.chkUseTimeCount.UseVisualStyleBackColor = True
+        Me.chkNoUseTimeCount.AutoCheck = False
+        Me.chkNoUseTimeCount.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.chkNoUseTimeCount.Font = New System.Drawing.Font("メイリオ", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
+        Me.chkNoUseTimeCount.ForeColor = System.Drawing.Color.Black
+        Me.chkNoUseTimeCount.Location = New System.Drawing.Point(650, 176)
+        Me.chkNoUseTimeCount.Name = "chkNoUseTimeCount"
+        Me.chkNoUseTimeCount.Size = New System.Drawing.Size(21, 22)
+        Me.chkNoUseTimeCount.TabIndex = 21
+        Me.chkNoUseTimeCount.TabStop = False
+        Me.chkNoUseTimeCount.Text = "試験時間をカウントしない"
+        Me.chkNoUseTimeCount.UseVisualStyleBackColor = True
         '
         'lblStartDate
         '
@@ -491,7 +491,7 @@ Partial Class velrovikPrintResult
         Me.pnlPrint.Controls.Add(Me.Label16)
         Me.pnlPrint.Controls.Add(Me.lblStartDate)
         Me.pnlPrint.Controls.Add(Me.lblSelectExam)
-        Me.pnlPrint.Controls.Add(Me.chkUseTimeCount)
+        Me.pnlPrint.Controls.Add(Me.chkNoUseTimeCount)
         Me.pnlPrint.Controls.Add(Me.Label11)
         Me.pnlPrint.Controls.Add(Me.chkUseResult)
         Me.pnlPrint.Controls.Add(Me.chkUseAnswer)
@@ -665,7 +665,7 @@ Partial Class velrovikPrintResult
     Friend WithEvents pnlStandardList As Panel
     Friend WithEvents chkUseAnswer As CheckBox
     Friend WithEvents chkUseResult As CheckBox
-    Friend WithEvents chkUseTimeCount As CheckBox
+    Friend WithEvents chkNoUseTimeCount As CheckBox
     Friend WithEvents lblStartDate As Label
     Friend WithEvents lblExamTime As Label
     Friend WithEvents lblReviewTime As Label

@@ -87,7 +87,7 @@ Public Class velrovikPrintResult
             lblReviewTime.Text = objClsExamTimer.GetResultTimeString
         End If
 
-        chkUseTimeCount.Checked = _StartMenu.Exam.NoUseTimeCount
+        chkNoUseTimeCount.Checked = _StartMenu.Exam.NoUseTimeCount
         chkUseResult.Checked = _StartMenu.Exam.UseResult
         chkUseAnswer.Checked = _StartMenu.Exam.UseAnswer
         ' If the rate is fractional, CInt rounds half to even, e.g. 72.5 prints 72 and 73.5 prints
